@@ -1,0 +1,6 @@
+Module AppSettings
+    ''' <summary>
+    ''' This is a public field rather than a constant, so it can change at run time.
+    ''' </summary>
+    Public Version As String = "v2"
+End Module

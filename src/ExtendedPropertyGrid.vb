@@ -1,0 +1,175 @@
+Imports System.ComponentModel
+Imports System.Windows.Forms
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.ComponentModel.Design
+
+''' <summary>
+''' PropertyGrid that can fit its splitter to the widest property label and theme its built-in
+''' toolbar. It uses reflection on private members of the framework's grid view.
+''' </summary>
+Public Class ExtendedPropertyGrid
+
+    'custom properties
+    Protected customProperties As CustomPropertyCollection
+    Protected _useCustomProperties As Boolean
+    Protected _autoFitSplitter As Boolean
+
+    'reflected properties, to move the splitter automatically
+    Protected _gridView As Object
+    Protected _allGridEntriesField As FieldInfo
+    Protected _labelWidthField As FieldInfo
+    Protected _gridToolStrip As ToolStrip = Nothing
+    Protected _flatToolbar As Boolean
+
+    Public Sub New()
+        InitializeComponent()
+
+        Me.customProperties = New CustomPropertyCollection()
+
+        'System.Windows.Forms.PropertyGridInternal.PropertyGridView
+        _gridView = MyBase.GetType().BaseType.InvokeMember("gridView", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.GetField, Nothing, Me, Nothing)
+        _allGridEntriesField = _gridView.GetType().GetField("allGridEntries", BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.NonPublic)
+        _labelWidthField = _gridView.GetType().GetField("labelWidth", BindingFlags.DeclaredOnly Or BindingFlags.NonPublic Or BindingFlags.Instance)
+
+        ' The first ToolStrip child is taken to be the grid's own toolbar.
+        For Each ctrl As Control In Me.Controls
+            If TypeOf ctrl Is ToolStrip Then
+                _gridToolStrip = TryCast(ctrl, ToolStrip)
+                Exit For
+            End If
+        Next
+        If _gridToolStrip IsNot Nothing Then
+            ' _flatToolbar is still False here, so the toolbar starts with the professional
+            ' renderer.
+            ApplyRenderer(_flatToolbar)
+        End If
+    End Sub
+
+    Public Sub SetSplitterPosition(ByVal loc As Integer)
+        _gridView.GetType().InvokeMember("MoveSplitterTo", BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, _gridView, New [Object]() {loc})
+    End Sub
+
+    ''' <summary>
+    ''' Refitting after each refresh keeps the splitter matched to the labels of the object now
+    ''' shown.
+    ''' </summary>
+    Public Overloads Overrides Sub Refresh()
+        MyBase.Refresh()
+        If _autoFitSplitter Then
+            Me.FitSplitterToLabels(32)
+        End If
+    End Sub
+
+    Protected Sub FitSplitterToLabels(Optional ByVal extraBorder As Integer = 32)
+        ' Reads the grid view's private entry list. It is Nothing before any object has been
+        ' shown.
+        Dim allitems As GridItemCollection = DirectCast(Me._allGridEntriesField.GetValue(_gridView), GridItemCollection)
+
+        If allitems Is Nothing Then Return
+
+        Dim g As Graphics = Graphics.FromHwnd(Me.Handle)
+
+        Dim itemWidth As Integer = 0
+        Dim maxWidth As Integer = 0
+        ' Only Property rows are measured; category headers are skipped. Example: a 90 px label
+        ' with extraBorder 32 gives 122. If there are no property rows, maxWidth stays 0 and the
+        ' splitter moves to 0.
+        For Each item As GridItem In allitems
+            If item.GridItemType <> GridItemType.Property Then
+                Continue For
+            End If
+
+            itemWidth = CInt(g.MeasureString(item.Label, Me.Font).Width + extraBorder)
+            If itemWidth > maxWidth Then maxWidth = itemWidth
+        Next
+
+        _gridView.GetType().InvokeMember("MoveSplitterTo", BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, _gridView, New [Object]() {maxWidth})
+    End Sub
+
+    ''' <summary>
+    ''' The professional colors are taken from BackColor at call time. A later BackColor change does
+    ''' not re-theme the toolbar until this runs again.
+    ''' </summary>
+    Protected Sub ApplyRenderer(ByVal flat As Boolean)
+        If flat Then
+            _gridToolStrip.Renderer = New ToolStripSystemRenderer()
+        Else
+            Dim toolColors As New ColorTable2()
+            toolColors.UseSystemColors = False
+            toolColors.color_2 = frmMain.BlendColors(Me.BackColor, System.Drawing.Color.Gray, 50)
+            toolColors.color_3 = ControlPaint.Light(BackColor)
+            toolColors.color_4 = BackColor
+            toolColors.color_5 = frmMain.BlendColors(Me.BackColor, toolColors.color_2, 100)
+            toolColors.color_11 = Me.BackColor
+            toolColors.color_12 = Me.BackColor
+            toolColors.color_9 = Me.BackColor
+            toolColors.color_8 = toolColors.color_5
+            toolColors.color_10 = toolColors.color_2
+            toolColors.color_0 = toolColors.color_5
+            toolColors.color_1 = toolColors.color_3
+            toolColors.color_6 = toolColors.color_5
+            toolColors.color_7 = toolColors.color_4
+            toolColors.color_14 = toolColors.color_2
+            toolColors.color_17 = toolColors.color_5
+            toolColors.color_13 = toolColors.color_3
+            toolColors.color_18 = toolColors.color_3
+            toolColors.color_19 = toolColors.color_4
+            toolColors.color_20 = toolColors.color_5
+            toolColors.color_21 = toolColors.color_11
+            toolColors.color_22 = toolColors.color_12
+
+            _gridToolStrip.Renderer = New ToolStripProfessionalRenderer(toolColors)
+        End If
+    End Sub
+
+
+    <Category("Behavior"), Description("Set the collection of the CustomProperty. Set ShowCustomProperties to True to enable it.")> _
+    Public ReadOnly Property Properties() As CustomPropertyCollection
+        Get
+            Return customProperties
+        End Get
+    End Property
+
+    <DefaultValue(False), Category("Behavior"), Description("Move automatically the splitter to better fit all the properties shown.")> _
+     Public Property AutoFitSplitter() As Boolean
+        Get
+            Return Me._autoFitSplitter
+        End Get
+        Set(ByVal value As Boolean)
+            Me._autoFitSplitter = value
+            ' Fits at once instead of waiting for the next Refresh.
+            If value Then
+                Me.FitSplitterToLabels(32)
+            End If
+        End Set
+    End Property
+
+    <DefaultValue(False), Category("Behavior"), Description("Use the custom properties collection.")> _
+    Public Property UseCustomProperties() As Boolean
+        Get
+            Return Me._useCustomProperties
+        End Get
+        Set(ByVal value As Boolean)
+            ' Setting False does not restore the previous SelectedObject; it only clears the flag.
+            If value Then
+                Me.SelectedObject = Me.customProperties
+            End If
+            Me._useCustomProperties = value
+        End Set
+    End Property
+
+    <Category("Appearance")> _
+    <DefaultValue(False)> _
+    <System.ComponentModel.Description("Draw a flat toolbar")> _
+    Public Property FlatToolbar() As Boolean
+        Get
+            Return _flatToolbar
+        End Get
+        Set(ByVal Value As Boolean)
+            _flatToolbar = Value
+            ApplyRenderer(_flatToolbar)
+        End Set
+    End Property
+End Class
