@@ -2,5 +2,5 @@ Module AppSettings
     ''' <summary>
     ''' This is a public field rather than a constant, so it can change at run time.
     ''' </summary>
-    Public Version As String = "v2"
+    Public Version As String = "v4"
 End Module

@@ -25,13 +25,13 @@ Module AppSettings2
     ''' </summary>
     Public _menuFont As Font = SystemInformation.MenuFont
     Public _menuFontName As String = SystemInformation.MenuFont.Name
-    Public _isWindowsVistaOrLater As Boolean = Environment.OSVersion.Version.Major >= 6
+    Public _isWindowsVistaOrLater As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 6
     Public _dropShadowEnabled As Boolean = Environment.OSVersion.Version.ToString() >= New Version(5, 1, 0).ToString()
     ''' <summary>
     ''' AndAlso short-circuits, so DwmIsCompositionEnabled is only called on Windows 6.0 and later,
     ''' where the DWM API exists.
     ''' </summary>
-    Public _isCompositionEnabled As Boolean = If(Environment.OSVersion.Version.Major >= 6 AndAlso NativeHelpers.DwmIsCompositionEnabled(), True, False)
+    Public _isCompositionEnabled As Boolean = If(_isWindowsVistaOrLater AndAlso NativeHelpers.DwmIsCompositionEnabled(), True, False)
 
 
     ''' <summary>

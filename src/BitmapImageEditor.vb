@@ -48,14 +48,14 @@ Public Class BitmapImageEditor
                                 loadedIcon = New Icon(descriptor.FileName)
                                 objectValue = loadedIcon
                                 ' 显示在预览框
-                                frmMain.PreviewBox.PreviewImage = _
+                                frmMain.PreviewBox.Image = _
                                    CType(objectValue, Icon).ToBitmap()
                             Else
                                 ' A Bitmap built from a file keeps that file open while it lives.
                                 loadedBitmap = New Bitmap(descriptor.FileName)
                                 objectValue = loadedBitmap
                                 ' 显示在预览框
-                                frmMain.PreviewBox.PreviewImage = CType(objectValue, Bitmap)
+                                frmMain.PreviewBox.Image = CType(objectValue, Bitmap)
                             End If
                         End If
                     End If

@@ -28,8 +28,9 @@ Public Class ExtendedPropertyGrid
 
         Me.customProperties = New CustomPropertyCollection()
 
-        'System.Windows.Forms.PropertyGridInternal.PropertyGridView
-        _gridView = MyBase.GetType().BaseType.InvokeMember("gridView", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.GetField, Nothing, Me, Nothing)
+        'System.Windows.Forms.PropertyGridInternal.PropertyGridView; Mono names the field property_grid_view
+        Dim gridViewName As String = If(GetType(PropertyGrid).GetField("gridView", BindingFlags.NonPublic Or BindingFlags.Instance) Is Nothing, "property_grid_view", "gridView")
+        _gridView = GetType(PropertyGrid).InvokeMember(gridViewName, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.GetField, Nothing, Me, Nothing)
         _allGridEntriesField = _gridView.GetType().GetField("allGridEntries", BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.NonPublic)
         _labelWidthField = _gridView.GetType().GetField("labelWidth", BindingFlags.DeclaredOnly Or BindingFlags.NonPublic Or BindingFlags.Instance)
 
@@ -48,6 +49,11 @@ Public Class ExtendedPropertyGrid
     End Sub
 
     Public Sub SetSplitterPosition(ByVal loc As Integer)
+        If _labelWidthField Is Nothing Then
+            ' Mono's grid view places its splitter by a share of its width.
+            _gridView.GetType().InvokeMember("SplitterPercent", BindingFlags.SetProperty Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, _gridView, New [Object]() {loc / CType(_gridView, Control).Width})
+            Return
+        End If
         _gridView.GetType().InvokeMember("MoveSplitterTo", BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, _gridView, New [Object]() {loc})
     End Sub
 
@@ -65,7 +71,16 @@ Public Class ExtendedPropertyGrid
     Protected Sub FitSplitterToLabels(Optional ByVal extraBorder As Integer = 32)
         ' Reads the grid view's private entry list. It is Nothing before any object has been
         ' shown.
-        Dim allitems As GridItemCollection = DirectCast(Me._allGridEntriesField.GetValue(_gridView), GridItemCollection)
+        Dim allitems As IEnumerable
+        If _allGridEntriesField IsNot Nothing Then
+            allitems = DirectCast(Me._allGridEntriesField.GetValue(_gridView), GridItemCollection)
+        Else
+            ' Mono's grid view keeps no such list: the root item holds the categories, and they
+            ' hold the properties.
+            Dim root As GridItem = DirectCast(GetType(PropertyGrid).InvokeMember("RootGridItem", BindingFlags.GetProperty Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Me, Nothing), GridItem)
+            If root Is Nothing Then Return
+            allitems = root.GridItems.Cast(Of GridItem).SelectMany(Function(category) category.GridItems.Cast(Of GridItem).Concat({category}))
+        End If
 
         If allitems Is Nothing Then Return
 
@@ -85,7 +100,7 @@ Public Class ExtendedPropertyGrid
             If itemWidth > maxWidth Then maxWidth = itemWidth
         Next
 
-        _gridView.GetType().InvokeMember("MoveSplitterTo", BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, _gridView, New [Object]() {maxWidth})
+        SetSplitterPosition(maxWidth)
     End Sub
 
     ''' <summary>

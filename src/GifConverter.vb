@@ -72,6 +72,8 @@ Friend Class GifConverter
                 lockData.PixelFormat = 137224
 
                 Dim nativeImageField As System.Reflection.FieldInfo = GetType(Bitmap).GetField("nativeImage", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)
+                ' Mono keeps the handle in Image's internal field nativeObject.
+                If nativeImageField Is Nothing Then nativeImageField = GetType(Image).GetField("nativeObject", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)
                 Dim nativeImage As IntPtr = CType(nativeImageField.GetValue(source), IntPtr)
                 Dim bufferHandle As GCHandle = GCHandle.Alloc(rgbBuffer, GCHandleType.Pinned)
                 Dim bufferPointer As IntPtr = bufferHandle.AddrOfPinnedObject()

@@ -47,8 +47,9 @@ Public Class NativeHelpers
             End If
         Catch
         End Try
-        ' On failure the buffer stays empty, and the original name is returned below.
-        NativeHelpers.GetShortPathName(str, buffer, buffer.Capacity)
+        ' On failure the buffer stays empty, and the original name is returned below; off Windows
+        ' there is no short name to ask for.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then NativeHelpers.GetShortPathName(str, buffer, buffer.Capacity)
         If buffer.ToString() <> "" Then
             ' The Replace merges doubled separators when the short folder already ends in one, so
             ' "C:\" and "a.txt" give "C:\a.txt".

@@ -550,6 +550,14 @@ Public Class frmAbout
         format1.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' The small downward arrow drawn in a box at each end of the licence line, with its top left
+    ''' corner at (x, y).
+    ''' </summary>
+    Private Function method_3(ByVal x As Integer, ByVal y As Integer) As Point()
+        Return New Point() {New Point(x + 1, y), New Point(x + 6, y), New Point(x + 3, y + 3)}
+    End Function
+
     Private Sub Label2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Label2.Click
         ' Built once on first click and reused. Items depend on _isFreeware, and their Tag of 0 or
         ' 1 drives LicenseMenuItem_Click.

@@ -22,7 +22,7 @@ Public Class frmMain
     Private _undoList As ArrayList = New ArrayList()
 
     ' 最近使用的文件所在的注册表项
-    Private _mruKeyPath As String = "Software\VB and VBA Program Settings\" & AppSettings2._resourceName & "\Settings"
+    Private _mruKeyPath As String = "Software\VB and VBA Program Settings\" & AppSettings2._resourceName & "\设置"
 
     Private WithEvents cbSearch As ToolStripComboBox = New ToolStripComboBox()
 
@@ -508,7 +508,7 @@ FontFound:
         PreviewBox.Size = New System.Drawing.Size(40, 24)
         PreviewBox.TabIndex = 10
         PreviewBox.TabStop = False
-        PreviewBox.ImageFitMode = PictureBoxEx.FitMode.Center
+        PreviewBox.Mode = PictureBoxEx.FitMode.Center
         Panel1.Controls.Add(PreviewBox)
 
         lblComment.Visible = False
@@ -1673,7 +1673,7 @@ FontFound:
                 End If
 
                 ' 添加到当前的资源
-                _document.Add(name, resourceType, CObj(path), value)
+                _document.Add(name, resourceType, path, value)
             Next
 
             _document.IsDirty = False
@@ -2074,7 +2074,7 @@ FontFound:
         ' 在设计器宿主中创建要编辑的图像列表
         Dim services As New ServiceContainer
         Dim designerHost As IDesignerHost = _
-            New DesignSelection.DesignerHost(services)
+            New DesignSelection.DesignHost(services)
         Dim hostForm As Form = DirectCast(designerHost.CreateComponent(GetType(Form), "Form1"), Form)
         _editImages = DirectCast(designerHost.CreateComponent(GetType(ImageList), "ImageList1"), ImageList)
 
