@@ -1,0 +1,101 @@
+Imports System.Collections.Concurrent
+Imports System.Reflection
+
+''' <summary>
+''' Mono's WinForms keeps to the first thread that touches it, so every test runs its form code
+''' through Run on one thread. The main window is made once and never closed: closing it ends the
+''' process.
+''' </summary>
+Public Module Ui
+    Private ReadOnly _work As New BlockingCollection(Of Action)
+    Private _thread As Threading.Thread
+    Private _main As frmMain
+    Private _answers As New Queue(Of DialogResult)
+    Private _timer As Timer
+
+    ''' <summary>The texts of the message boxes answered since the last Answer call.</summary>
+    Public Messages As New List(Of String)
+
+    Public Sub Run(ByVal action As Action)
+        SyncLock _work
+            If _thread Is Nothing Then
+                _thread = New Threading.Thread(Sub()
+                                                   For Each item As Action In _work.GetConsumingEnumerable()
+                                                       item()
+                                                   Next
+                                               End Sub)
+                _thread.IsBackground = True
+                _thread.SetApartmentState(Threading.ApartmentState.STA)
+                _thread.Start()
+            End If
+        End SyncLock
+        Dim failure As Exception = Nothing
+        Dim done As New Threading.ManualResetEvent(False)
+        _work.Add(Sub()
+                      Try
+                          action()
+                      Catch ex As Exception
+                          failure = ex
+                      End Try
+                      done.Set()
+                  End Sub)
+        done.WaitOne()
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ''' <summary>
+    ''' The main window, shown with no file open. Its settings file lies in a folder of its own.
+    ''' </summary>
+    Public Function Main() As frmMain
+        If _main Is Nothing Then
+            Dim folder As String = Path.Combine(Path.GetTempPath(), "app-tests-" & Process.GetCurrentProcess().Id)
+            Directory.CreateDirectory(folder)
+            AppSettings2._configFilePath = Path.Combine(folder, "settings.xml")
+            _main = New frmMain()
+            _main.Show()
+            Application.DoEvents()
+            _timer = New Timer()
+            _timer.Interval = 50
+            AddHandler _timer.Tick, AddressOf AnswerOpenDialogs
+            _timer.Start()
+        End If
+        _main.ToolbarControl1.Items(3).PerformClick()
+        Application.DoEvents()
+        Return _main
+    End Function
+
+    ''' <summary>
+    ''' The next modal boxes get these answers, in order; their texts are kept in Messages.
+    ''' </summary>
+    Public Sub Answer(ByVal ParamArray answers() As DialogResult)
+        _answers = New Queue(Of DialogResult)(answers)
+        Messages.Clear()
+    End Sub
+
+    Private Sub AnswerOpenDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each form As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            If form.Modal AndAlso _answers.Count > 0 Then
+                Dim text As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Messages.Add(If(text Is Nothing, form.Text, CStr(text.GetValue(form))))
+                form.DialogResult = _answers.Dequeue()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>A file in the test's temporary folder.</summary>
+    Public Function TempFile(ByVal name As String) As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "app-tests-" & Process.GetCurrentProcess().Id)
+        Directory.CreateDirectory(folder)
+        Return Path.Combine(folder, name)
+    End Function
+
+    ''' <summary>Calls one of the form's own handlers or methods by name.</summary>
+    Public Function Invoke(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
+        Return target.GetType().InvokeMember(name, BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance, Nothing, target, args)
+    End Function
+
+    ''' <summary>Reads one of the form's private fields.</summary>
+    Public Function Field(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+    End Function
+End Module
