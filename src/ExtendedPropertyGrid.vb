@@ -140,6 +140,20 @@ Public Class ExtendedPropertyGrid
     End Sub
 
 
+    ''' <summary>
+    ''' Windows reads the object's properties anew when the same object is set again, which the
+    ''' callers rely on after each change; Mono's grid ignores that, so there it is cleared first.
+    ''' </summary>
+    Public Shadows Property SelectedObject() As Object
+        Get
+            Return MyBase.SelectedObject
+        End Get
+        Set(ByVal value As Object)
+            If _labelWidthField Is Nothing AndAlso value IsNot Nothing AndAlso value Is MyBase.SelectedObject Then MyBase.SelectedObject = Nothing
+            MyBase.SelectedObject = value
+        End Set
+    End Property
+
     <Category("Behavior"), Description("Set the collection of the CustomProperty. Set ShowCustomProperties to True to enable it.")> _
     Public ReadOnly Property Properties() As CustomPropertyCollection
         Get

@@ -92,7 +92,7 @@ Public Class ResourceDocument
 
     ' Resource names are unique.
     Private Sub Insert(ByVal descriptor As ResourcePropertyDescriptor)
-        If _resources.Find(descriptor.ResourceName, False) IsNot Nothing Then
+        If Find(descriptor.ResourceName) IsNot Nothing Then
             Throw New ArgumentException("资源名称必须是唯一的", descriptor.ResourceName)
         End If
         _resources.Add(descriptor)
@@ -116,9 +116,15 @@ Public Class ResourceDocument
     ''' Deletes a resource that is about to be replaced under the same name; this is not undone.
     ''' </summary>
     Public Sub Delete(ByVal name As String)
-        _resources.Remove(_resources.Find(name, False))
+        _resources.Remove(Find(name))
         IsDirty = True
     End Sub
+
+    ' Mono's PropertyDescriptorCollection.Find still finds a removed descriptor, so the collection
+    ' is searched here.
+    Private Function Find(ByVal name As String) As PropertyDescriptor
+        Return _resources.Cast(Of PropertyDescriptor).FirstOrDefault(Function(descriptor) descriptor.Name = name)
+    End Function
 
     ''' <summary>
     ''' Brings back the last deleted resource and returns it.

@@ -10,7 +10,7 @@ Public Module Ui
     Private ReadOnly _work As New BlockingCollection(Of Action)
     Private _thread As Threading.Thread
     Private _main As frmMain
-    Private _answers As New Queue(Of DialogResult)
+    Private _answers As New Queue(Of Object)
     Private _timer As Timer
 
     ''' <summary>The texts of the message boxes answered since the last Answer call.</summary>
@@ -40,7 +40,7 @@ Public Module Ui
                       done.Set()
                   End Sub)
         done.WaitOne()
-        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+        If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
     End Sub
 
     ''' <summary>
@@ -60,27 +60,46 @@ Public Module Ui
             _timer.Start()
         End If
         _main.ToolbarControl1.Items(3).PerformClick()
+        ' What Application.Idle would run; Mono's DoEvents does not raise it.
+        _main.UpdateToolbarState(_main, EventArgs.Empty)
         Application.DoEvents()
         Return _main
     End Function
 
     ''' <summary>
-    ''' The next modal boxes get these answers, in order; their texts are kept in Messages.
+    ''' The next modal boxes get these answers, in order: a DialogResult, or for a file dialog the
+    ''' path to type into it. Their texts are kept in Messages.
     ''' </summary>
-    Public Sub Answer(ByVal ParamArray answers() As DialogResult)
-        _answers = New Queue(Of DialogResult)(answers)
+    Public Sub Answer(ByVal ParamArray answers() As Object)
+        _answers = New Queue(Of Object)(answers)
         Messages.Clear()
     End Sub
 
     Private Sub AnswerOpenDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each form As Form In Application.OpenForms.Cast(Of Form).ToArray()
-            If form.Modal AndAlso _answers.Count > 0 Then
+            If form.Modal AndAlso form.Visible AndAlso _answers.Count > 0 Then
                 Dim text As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Messages.Add(If(text Is Nothing, form.Text, CStr(text.GetValue(form))))
-                form.DialogResult = _answers.Dequeue()
+                Dim answer As Object = _answers.Dequeue()
+                Dim controls As Control() = AllControls(form).ToArray()
+                If TypeOf answer Is String Then
+                    controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = CStr(answer)
+                    answer = DialogResult.OK
+                End If
+                ' A dialog's own button is pressed where it has one, so that it takes its input.
+                Dim button As Button = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso (b.DialogResult = DirectCast(answer, DialogResult) OrElse (answer.Equals(DialogResult.OK) AndAlso {"OK", "Open", "Save"}.Contains(b.Text.Replace("&", "")))))
+                If text Is Nothing AndAlso button IsNot Nothing Then
+                    button.PerformClick()
+                Else
+                    form.DialogResult = DirectCast(answer, DialogResult)
+                End If
             End If
         Next
     End Sub
+
+    Private Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
 
     ''' <summary>A file in the test's temporary folder.</summary>
     Public Function TempFile(ByVal name As String) As String
