@@ -1167,7 +1167,7 @@ FontFound:
                     Dim bitmap As Bitmap = CType(TempImages.Images(i), Bitmap)
                     bitmap.MakeTransparent()
                     Dim gifEncoder As New GifConverter()
-                    gifEncoder.SaveAsGif(FolderDialog.SelectedPath & "\" & lvImageList.SelectedItems(0).Text.Split(CChar("."))(0) & CStr(i) & ".gif", bitmap, 256, True)
+                    gifEncoder.SaveAsGif(FolderDialog.SelectedPath & Path.DirectorySeparatorChar & lvImageList.SelectedItems(0).Text.Split(CChar("."))(0) & CStr(i) & ".gif", bitmap, 256, True)
                 Next
             Catch ex As Exception
                 MessageBox.Show(ex.ToString(), _
@@ -1191,7 +1191,7 @@ FontFound:
                 For i As Integer = 0 To TempImages.Images.Count - 1
                     Dim bitmap As Bitmap = CType(TempImages.Images(i), Bitmap)
                     bitmap.MakeTransparent()
-                    bitmap.Save(FolderDialog.SelectedPath & "\" & lvImageList.SelectedItems(0).Text.Split(CChar("."))(0) & CStr(i) & ".png", ImageFormat.Png)
+                    bitmap.Save(FolderDialog.SelectedPath & Path.DirectorySeparatorChar & lvImageList.SelectedItems(0).Text.Split(CChar("."))(0) & CStr(i) & ".png", ImageFormat.Png)
                 Next
             Catch ex As Exception
                 MessageBox.Show(ex.ToString(), _
@@ -1983,7 +1983,7 @@ FontFound:
                     index += searchText.Length
                     lineEnd = source.IndexOf(ControlChars.Cr, index)
                     If lineEnd > 0 AndAlso _
-                        (lineEnd - index) < 80 Then
+                        (lineEnd - index) < 120 Then
 
                         ' 颜色分量，例如 FromArgb(CType(CType(255, Byte), Integer), ...)
                         Try
@@ -2097,13 +2097,21 @@ FontFound:
         imageListEditor.ShowDialog()
 
         ' 用编辑后的图像流替换当前条目
+        Dim editedImages As ImageList = DirectCast(imageListEditor.PropertyGrid1.SelectedObject, ImageList)
+        Dim editedStream As ImageListStreamer = editedImages.ImageStream
+        ' Mono 的图像流只引用图像集合，其 images 与 image_size 字段为空，无法序列化
+        Dim imagesField As FieldInfo = GetType(ImageListStreamer).GetField("images", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If imagesField IsNot Nothing AndAlso editedStream IsNot Nothing Then
+            imagesField.SetValue(editedStream, editedImages.Images.Cast(Of Image).ToArray())
+            GetType(ImageListStreamer).GetField("image_size", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(editedStream, editedImages.ImageSize)
+        End If
         RemoveHandler PropertyGrid1.SelectedGridItemChanged, AddressOf PropertyGrid1_SelectedGridItemChanged
         _document.Delete(lvImageList.SelectedItems(0).Text)
         Me.AddResource( _
             lvImageList.SelectedItems(0).Text, _
             GetType(ImageListStreamer), _
             "", _
-            DirectCast(imageListEditor.PropertyGrid1.SelectedObject, ImageList).ImageStream)
+            editedStream)
         AddHandler PropertyGrid1.SelectedGridItemChanged, AddressOf PropertyGrid1_SelectedGridItemChanged
         PropertyGrid1.SelectedObject = _document
 

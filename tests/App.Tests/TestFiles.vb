@@ -63,3 +63,41 @@ Public Module TestFiles
         Return file
     End Function
 End Module
+
+Public Module ImageFiles
+    ''' <summary>Four quadrants: red, green, blue and yellow.</summary>
+    Public Function Quadrants(ByVal size As Integer) As Bitmap
+        Dim bitmap As New Bitmap(size, size, Imaging.PixelFormat.Format24bppRgb)
+        Using g As Graphics = Graphics.FromImage(bitmap)
+            Dim half As Integer = size \ 2
+            g.FillRectangle(Brushes.Red, 0, 0, half, half)
+            g.FillRectangle(Brushes.Lime, half, 0, half, half)
+            g.FillRectangle(Brushes.Blue, 0, half, half, half)
+            g.FillRectangle(Brushes.Yellow, half, half, half, half)
+        End Using
+        Return bitmap
+    End Function
+
+    ''' <summary>
+    ''' A .resx holding the image list "ImageList1.ImageStream" (four quadrants, then four blue
+    ''' squares: Mono reads back a list of one row of four or fewer as blank) and the bitmap "pic".
+    ''' </summary>
+    Public Function ImageListFile(ByVal name As String) As String
+        Dim list As New ImageList() With {.ImageSize = New Size(16, 16), .ColorDepth = ColorDepth.Depth32Bit}
+        list.Images.Add(Quadrants(16))
+        For i As Integer = 1 To 4
+            list.Images.Add(TestFiles.Square(Color.Blue, 16))
+        Next
+        Dim streamer As ImageListStreamer = list.ImageStream
+        ' Mono's streamer from an ImageList is serialized from these fields, which it leaves empty.
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(ImageListStreamer).GetField("images", flags).SetValue(streamer, list.Images.Cast(Of Image).ToArray())
+        GetType(ImageListStreamer).GetField("image_size", flags).SetValue(streamer, list.ImageSize)
+        Dim file As String = Ui.TempFile(name)
+        Using writer As New Resources.ResXResourceWriter(file)
+            writer.AddResource("ImageList1.ImageStream", streamer)
+            writer.AddResource("pic", Quadrants(32))
+        End Using
+        Return file
+    End Function
+End Module
