@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.ComponentModel.Design
+Imports System.Reflection
 Imports System.Resources
 Imports System.Xml
 
@@ -39,6 +40,10 @@ Public Class ResourceDocument
             ' An empty entry has no type of its own.
             _resources.Add(New ResourcePropertyDescriptor(Me, CStr(entry.Key), If(value Is Nothing, GetType(Object), value.GetType), value, comment))
             If TypeOf value Is ImageListStreamer Then
+                ' Mono reads a pixel of the first image as the list's back colour, and on writing
+                ' makes that colour transparent in each image that starts with it; it is cleared.
+                Dim backColorField As FieldInfo = GetType(ImageListStreamer).GetField("back_color", BindingFlags.NonPublic Or BindingFlags.Instance)
+                If backColorField IsNot Nothing Then backColorField.SetValue(value, Color.Empty)
                 Dim item As ListViewItem = listView.Items.Add(CStr(entry.Key), 0)
                 item.Tag = value
             End If

@@ -75,6 +75,12 @@ Public Class ImageTests
                    ' The list was made through the design host, sited in it.
                    Assert.Equal("ImageList1", edited.Site.Name)
                    main.ToolbarControl1.Items(4).PerformClick()
+                   ' Opened and saved once more, the list keeps every image.
+                   main.LoadFile(file)
+                   Grid.Select(main, "Bitmap", "pic")
+                   main.txtData.Text = ""
+                   DirectCast(Ui.Field(main, "_document"), ResourceDocument).IsDirty = True
+                   main.ToolbarControl1.Items(4).PerformClick()
                    main.LoadFile(file)
                    main.TempImages.ImageStream = DirectCast(main.lvImageList.Items(0).Tag, ImageListStreamer)
                    Assert.Equal(6, main.TempImages.Images.Count)

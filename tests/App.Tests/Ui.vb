@@ -12,6 +12,8 @@ Public Module Ui
     Private _main As frmMain
     Private _answers As New Queue(Of Object)
     Private _timer As Timer
+    Private _lastForm As Form
+    Private _lastAnswer As Object
 
     ''' <summary>The texts of the message boxes answered since the last Answer call.</summary>
     Public Messages As New List(Of String)
@@ -72,29 +74,46 @@ Public Module Ui
     ''' </summary>
     Public Sub Answer(ByVal ParamArray answers() As Object)
         _answers = New Queue(Of Object)(answers)
+        _lastForm = Nothing
         Messages.Clear()
     End Sub
 
     Private Sub AnswerOpenDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each form As Form In Application.OpenForms.Cast(Of Form).ToArray()
-            If form.Modal AndAlso form.Visible AndAlso _answers.Count > 0 Then
-                Dim text As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If Not form.Modal OrElse Not form.Visible Then Continue For
+            Dim text As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            ' A dialog still open after its answer (a file dialog that was busy) is answered again.
+            If form IsNot _lastForm Then
+                If _answers.Count = 0 Then Continue For
+                _lastForm = form
+                _lastAnswer = _answers.Dequeue()
+                ' A dialog shown again (Mono reuses their forms) takes the next answer.
+                AddHandler form.VisibleChanged, AddressOf ForgetClosedDialog
                 Messages.Add(If(text Is Nothing, form.Text, CStr(text.GetValue(form))))
-                Dim answer As Object = _answers.Dequeue()
-                Dim controls As Control() = AllControls(form).ToArray()
-                If TypeOf answer Is String Then
-                    controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = CStr(answer)
-                    answer = DialogResult.OK
-                End If
-                ' A dialog's own button is pressed where it has one, so that it takes its input.
-                Dim button As Button = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso (b.DialogResult = DirectCast(answer, DialogResult) OrElse (answer.Equals(DialogResult.OK) AndAlso {"OK", "Open", "Save"}.Contains(b.Text.Replace("&", "")))))
-                If text Is Nothing AndAlso button IsNot Nothing Then
-                    button.PerformClick()
-                Else
-                    form.DialogResult = DirectCast(answer, DialogResult)
-                End If
+            End If
+            Dim answer As Object = _lastAnswer
+            Dim controls As Control() = AllControls(form).ToArray()
+            If TypeOf answer Is String Then
+                ' A file dialog that is still being laid out is answered at a later tick.
+                Dim fileName As ComboBox = controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Visible)
+                If fileName Is Nothing Then Continue For
+                fileName.Text = CStr(answer)
+                answer = DialogResult.OK
+            End If
+            ' A dialog's own button is pressed where it has one, so that it takes its input.
+            Dim button As Button = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso (b.DialogResult = DirectCast(answer, DialogResult) OrElse (answer.Equals(DialogResult.OK) AndAlso {"OK", "Open", "Save"}.Contains(b.Text.Replace("&", "")))))
+            If text Is Nothing AndAlso button IsNot Nothing Then
+                ' Pressed after this tick, so that a box it opens is answered at the next one.
+                form.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
+            Else
+                form.DialogResult = DirectCast(answer, DialogResult)
             End If
         Next
+    End Sub
+
+    Private Sub ForgetClosedDialog(ByVal sender As Object, ByVal e As EventArgs)
+        If sender Is _lastForm AndAlso Not _lastForm.Visible Then _lastForm = Nothing
+        RemoveHandler DirectCast(sender, Form).VisibleChanged, AddressOf ForgetClosedDialog
     End Sub
 
     Private Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
