@@ -126,7 +126,7 @@ Public Class frmMain
                     AppSettings2._settingsXmlNodes = AppSettings2._settingsXml.DocumentElement.SelectNodes("/" & AppSettings2._resourceName & "/" & section)
                     If AppSettings2._settingsXmlNodes.Count > 0 Then
                         For Each attribute As XmlAttribute In AppSettings2._settingsXmlNodes(0).Attributes
-                            If AppSettings2._settingsXmlNodes(0).Attributes.Item(attribute.Name) IsNot Nothing Then
+                            If AppSettings2._settingsXmlNodes(0).Attributes(attribute.Name) IsNot Nothing Then
                                 SaveSetting(AppSettings2._resourceName, section, attribute.Name.Substring(1), AppSettings2._settingsXmlNodes(0).Attributes(attribute.Name).Value)
                             End If
                         Next

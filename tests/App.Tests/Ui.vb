@@ -70,7 +70,7 @@ Public Module Ui
 
     ''' <summary>
     ''' The next modal boxes get these answers, in order: a DialogResult, or for a file dialog the
-    ''' path to type into it. Their texts are kept in Messages.
+    ''' path to type into it, or for an input box its text. Their texts are kept in Messages.
     ''' </summary>
     Public Sub Answer(ByVal ParamArray answers() As Object)
         _answers = New Queue(Of Object)(answers)
@@ -94,8 +94,10 @@ Public Module Ui
             Dim answer As Object = _lastAnswer
             Dim controls As Control() = AllControls(form).ToArray()
             If TypeOf answer Is String Then
-                ' A file dialog that is still being laid out is answered at a later tick.
-                Dim fileName As ComboBox = controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Visible)
+                ' A file dialog that is still being laid out is answered at a later tick; an input
+                ' box takes the text in its text box.
+                Dim fileName As Control = controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Visible)
+                If fileName Is Nothing Then fileName = controls.OfType(Of TextBox).FirstOrDefault()
                 If fileName Is Nothing Then Continue For
                 fileName.Text = CStr(answer)
                 answer = DialogResult.OK
