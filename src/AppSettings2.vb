@@ -25,8 +25,9 @@ Module AppSettings2
     ''' </summary>
     Public _menuFont As Font = SystemInformation.MenuFont
     Public _menuFontName As String = SystemInformation.MenuFont.Name
+    ' These mean versions of Windows; Mono gives the kernel's version, so they are false off Windows.
     Public _isWindowsVistaOrLater As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 6
-    Public _dropShadowEnabled As Boolean = Environment.OSVersion.Version.ToString() >= New Version(5, 1, 0).ToString()
+    Public _dropShadowEnabled As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.ToString() >= New Version(5, 1, 0).ToString()
     ''' <summary>
     ''' AndAlso short-circuits, so DwmIsCompositionEnabled is only called on Windows 6.0 and later,
     ''' where the DWM API exists.

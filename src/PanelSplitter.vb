@@ -6,7 +6,8 @@ Public Class PanelSplitter
 
     Private _controlToHide As Control
     Private _splitterColor As Color = SystemColors.Control
-    Private _moved As Boolean
+    Private _downAt As Point
+    Private _sizeAtDown As Size
 
     Public UseAnimations As Boolean
     Public ExpandParentForm As Boolean
@@ -32,19 +33,17 @@ Public Class PanelSplitter
     End Property
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
-        _moved = False
+        _downAt = e.Location
+        If _controlToHide IsNot Nothing Then _sizeAtDown = _controlToHide.Size
         MyBase.OnMouseDown(e)
     End Sub
 
-    Protected Overrides Sub OnSplitterMoved(ByVal sevent As SplitterEventArgs)
-        _moved = True
-        MyBase.OnSplitterMoved(sevent)
-    End Sub
-
     ' A click that did not drag the splitter collapses or restores the control.
-    Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        MyBase.OnClick(e)
-        If Not _moved AndAlso _controlToHide IsNot Nothing Then
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        If e.Button = MouseButtons.Left AndAlso Math.Abs(e.X - _downAt.X) + Math.Abs(e.Y - _downAt.Y) <= 2 AndAlso _controlToHide IsNot Nothing Then
+            ' Mono's splitter sizes a hidden control to nothing on a click; it keeps its size.
+            _controlToHide.Size = _sizeAtDown
             _controlToHide.Visible = Not _controlToHide.Visible
             Invalidate()
         End If

@@ -19,10 +19,15 @@ Public Class WindowPartsTests
     Public Sub SplitterCollapsesAndRestoresTheAddPanel()
         Ui.Run(Sub()
                    Dim main As frmMain = Ui.Main()
-                   Ui.Invoke(main.Splitter1, "OnClick", EventArgs.Empty)
+                   Dim height As Integer = main.Panel1.Height
+                   Dim click As New MouseEventArgs(MouseButtons.Left, 1, 200, 3, 0)
+                   Ui.Invoke(main.Splitter1, "OnMouseDown", click)
+                   Ui.Invoke(main.Splitter1, "OnMouseUp", click)
                    Assert.False(main.Panel1.Visible)
-                   Ui.Invoke(main.Splitter1, "OnClick", EventArgs.Empty)
+                   Ui.Invoke(main.Splitter1, "OnMouseDown", click)
+                   Ui.Invoke(main.Splitter1, "OnMouseUp", click)
                    Assert.True(main.Panel1.Visible)
+                   Assert.Equal(height, main.Panel1.Height)
                End Sub)
     End Sub
 
