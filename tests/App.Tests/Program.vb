@@ -11,6 +11,7 @@ Module Program
 
     Function Main() As Integer
         Using runner As AssemblyRunner = AssemblyRunner.WithoutAppDomain(GetType(Program).Assembly.Location)
+            runner.OnTestStarting = Sub(info) Console.WriteLine("START " & info.TestDisplayName)
             runner.OnTestPassed = Sub(info) Threading.Interlocked.Increment(_passed)
             runner.OnTestFailed =
                 Sub(info)

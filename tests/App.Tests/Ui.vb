@@ -56,10 +56,6 @@ Public Module Ui
             _main = New frmMain()
             _main.Show()
             Application.DoEvents()
-            _timer = New Timer()
-            _timer.Interval = 50
-            AddHandler _timer.Tick, AddressOf AnswerOpenDialogs
-            _timer.Start()
         End If
         _main.ToolbarControl1.Items(3).PerformClick()
         ' What Application.Idle would run; Mono's DoEvents does not raise it.
@@ -73,6 +69,11 @@ Public Module Ui
     ''' path to type into it, or for an input box its text. Their texts are kept in Messages.
     ''' </summary>
     Public Sub Answer(ByVal ParamArray answers() As Object)
+        If _timer Is Nothing Then
+            _timer = New Timer() With {.Interval = 50}
+            AddHandler _timer.Tick, AddressOf AnswerOpenDialogs
+            _timer.Start()
+        End If
         _answers = New Queue(Of Object)(answers)
         _lastForm = Nothing
         Messages.Clear()
@@ -102,10 +103,10 @@ Public Module Ui
                 fileName.Text = CStr(answer)
                 answer = DialogResult.OK
             End If
-            ' A dialog's own button is pressed where it has one, so that it takes its input.
-            Dim button As Button = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso (b.DialogResult = DirectCast(answer, DialogResult) OrElse (answer.Equals(DialogResult.OK) AndAlso {"OK", "Open", "Save"}.Contains(b.Text.Replace("&", "")))))
+            ' A file dialog's own Open or Save button is pressed, so that it takes the typed name;
+            ' pressed after this tick, so that a box it opens is answered at the next one.
+            Dim button As Button = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso b.DialogResult = DialogResult.None AndAlso answer.Equals(DialogResult.OK) AndAlso {"Open", "Save", "OK"}.Contains(b.Text.Replace("&", "")))
             If text Is Nothing AndAlso button IsNot Nothing Then
-                ' Pressed after this tick, so that a box it opens is answered at the next one.
                 form.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
             Else
                 form.DialogResult = DirectCast(answer, DialogResult)
