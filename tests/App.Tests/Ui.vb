@@ -50,9 +50,7 @@ Public Module Ui
     ''' </summary>
     Public Function Main() As frmMain
         If _main Is Nothing Then
-            Dim folder As String = Path.Combine(Path.GetTempPath(), "app-tests-" & Process.GetCurrentProcess().Id)
-            Directory.CreateDirectory(folder)
-            AppSettings2._configFilePath = Path.Combine(folder, "settings.xml")
+            AppSettings2._configFilePath = TempFile("settings.xml")
             _main = New frmMain()
             _main.Show()
             Application.DoEvents()
