@@ -143,6 +143,7 @@ Public Class ExtendedPropertyGrid
     ''' <summary>
     ''' Windows reads the object's properties anew when the same object is set again, which the
     ''' callers rely on after each change; Mono's grid ignores that, so there it is cleared first.
+    ''' Mono also selects the default entry without raising SelectedGridItemChanged, so it is raised here.
     ''' </summary>
     Public Shadows Property SelectedObject() As Object
         Get
@@ -151,6 +152,7 @@ Public Class ExtendedPropertyGrid
         Set(ByVal value As Object)
             If _labelWidthField Is Nothing AndAlso value IsNot Nothing AndAlso value Is MyBase.SelectedObject Then MyBase.SelectedObject = Nothing
             MyBase.SelectedObject = value
+            If _labelWidthField Is Nothing AndAlso MyBase.SelectedGridItem IsNot Nothing Then OnSelectedGridItemChanged(New SelectedGridItemChangedEventArgs(Nothing, MyBase.SelectedGridItem))
         End Set
     End Property
 

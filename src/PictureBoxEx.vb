@@ -15,6 +15,8 @@ Partial Public Class PictureBoxEx
     Public Sub New()
         InitializeComponent()
         currentMode = FitMode.Fit
+        ' Mono's double buffer leaves a 24-bit image 32 pixels wide or more blank in a box of its own size.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then GetType(Control).GetMethod("SetStyle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Me.pictureBox1, New Object() {ControlStyles.OptimizedDoubleBuffer, False})
     End Sub
 
     Public Property Image() As System.Drawing.Image

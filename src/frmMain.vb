@@ -1036,7 +1036,7 @@ FontFound:
 
         ' 启动程序的新实例
         Try
-            Process.Start(GetType(frmMain).Assembly.GetName().CodeBase)
+            Process.Start(GetType(frmMain).Assembly.Location)
             Windows.Forms.Application.DoEvents()
         Catch ex As Exception
             MessageBox.Show(ex.Message.ToString(), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -12,6 +12,14 @@ Public Class DocumentTests
                    Assert.Equal(Color.Red.ToArgb(), DirectCast(frmMain.PreviewBox.Image, Bitmap).GetPixel(3, 3).ToArgb())
                    Grid.Select(main, "Bitmap", "logo")
                    Assert.Equal(Color.Blue.ToArgb(), DirectCast(frmMain.PreviewBox.Image, Bitmap).GetPixel(3, 3).ToArgb())
+                   ' What the screen shows at the preview's centre.
+                   main.Refresh()
+                   Using screen As New Bitmap(1, 1)
+                       Using g As Graphics = Graphics.FromImage(screen)
+                           g.CopyFromScreen(frmMain.PreviewBox.PointToScreen(New Point(frmMain.PreviewBox.Width \ 2, frmMain.PreviewBox.Height \ 2)), Point.Empty, New Size(1, 1))
+                       End Using
+                       Assert.Equal(Color.Blue.ToArgb(), screen.GetPixel(0, 0).ToArgb())
+                   End Using
                End Sub)
     End Sub
 

@@ -84,4 +84,26 @@ Public Class EditingTests
                    Assert.Equal({"Bitmap", "String"}, Grid.Categories(main))
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ReplacesTheBitmapSelectedOnOpeningThroughTheGridEditor()
+        Ui.Run(Sub()
+                   Dim main As frmMain = Ui.Main()
+                   Dim file As String = TestFiles.ResourceFile("replace.resx")
+                   main.LoadFile(file)
+                   Assert.Equal("logo", main.PropertyGrid1.SelectedGridItem.Label)
+                   ' The "..." button that Mono's grid shows beside the selected row.
+                   Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                   Dim view As Object = GetType(PropertyGrid).GetField("property_grid_view", flags).GetValue(main.PropertyGrid1)
+                   Dim textBox As Object = view.GetType().GetField("grid_textbox", flags).GetValue(view)
+                   Ui.Answer(TestFiles.Png("green.png", Color.Green))
+                   DirectCast(textBox.GetType().GetField("dialog_button", flags).GetValue(textBox), Button).PerformClick()
+                   Application.DoEvents()
+                   main.ToolbarControl1.Items(4).PerformClick()
+                   Using reader As New Resources.ResXResourceReader(file)
+                       Dim logo As Bitmap = reader.Cast(Of DictionaryEntry).Where(Function(entry) CStr(entry.Key) = "logo").Select(Function(entry) DirectCast(entry.Value, Bitmap)).Single()
+                       Assert.Equal(Color.Green.ToArgb(), logo.GetPixel(3, 3).ToArgb())
+                   End Using
+               End Sub)
+    End Sub
 End Class

@@ -12,4 +12,32 @@ Public Class MainWindowTests
                    Assert.Equal(15, main.ToolbarImages.Images.Count)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub NewWindowStartsASecondCopyOfTheProgram()
+        Ui.Run(Sub()
+                   Dim main As frmMain = Ui.Main()
+                   Dim before As Integer() = Process.GetProcesses().Select(Function(p) p.Id).ToArray()
+                   Ui.Answer(DialogResult.OK)
+                   main.ToolbarControl1.Items(0).PerformClick()
+                   Assert.Empty(Ui.Messages)
+                   ' The new process shows the test's command line until Mono has started the program in it.
+                   Dim started As Process = Nothing
+                   For tries As Integer = 1 To 100
+                       started = Process.GetProcesses().SingleOrDefault(Function(p) Not before.Contains(p.Id) AndAlso CommandLine(p).Contains("App.exe"))
+                       If started IsNot Nothing Then Exit For
+                       Threading.Thread.Sleep(100)
+                   Next
+                   Assert.False(started.HasExited)
+                   started.Kill()
+               End Sub)
+    End Sub
+
+    Private Shared Function CommandLine(ByVal process As Process) As String
+        Try
+            Return IO.File.ReadAllText("/proc/" & process.Id & "/cmdline")
+        Catch ex As IO.IOException
+            Return ""
+        End Try
+    End Function
 End Class

@@ -49,13 +49,13 @@ Public Module TestFiles
         Dim icon As New Icon(New MemoryStream(IconBytes(Color.Red)))
         If name.EndsWith(".resx") Then
             Using writer As New ResXResourceWriter(file)
-                writer.AddResource(New ResXDataNode("logo", Square(Color.Blue, 24)))
+                writer.AddResource(New ResXDataNode("logo", Square(Color.Blue, 32)))
                 writer.AddResource(New ResXDataNode("app", icon))
                 writer.AddResource(New ResXDataNode("greeting", "Hello world") With {.Comment = "shown at start"})
             End Using
         Else
             Using writer As New ResourceWriter(file)
-                writer.AddResource("logo", Square(Color.Blue, 24))
+                writer.AddResource("logo", Square(Color.Blue, 32))
                 writer.AddResource("app", icon)
                 writer.AddResource("greeting", "Hello world")
             End Using
