@@ -21,6 +21,8 @@ Public Class MainWindowTests
                    Ui.Answer(DialogResult.OK)
                    main.ToolbarControl1.Items(0).PerformClick()
                    Assert.Empty(Ui.Messages)
+                   ' The unused answer is dropped, so that it answers no later test's dialog.
+                   Ui.Answer()
                    ' The new process shows the test's command line until Mono has started the program in it.
                    Dim started As Process = Nothing
                    For tries As Integer = 1 To 100
