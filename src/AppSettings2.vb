@@ -202,7 +202,7 @@ Module AppSettings2
             Dim dateX As DateTime
             Dim itemY As ListViewItem = CType(y, ListViewItem)
             If itemX.SubItems.Count <> itemY.SubItems.Count Then
-                result = -1
+                result = itemX.SubItems.Count.CompareTo(itemY.SubItems.Count)
             End If
             If result = 0 Then
                 ' A per-column type overrides DataType, and the override stays stored in _dataType
@@ -278,7 +278,7 @@ Module AppSettings2
     End Class
 
     Friend Class MemoryOptimizer
-        Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal process As IntPtr, ByVal minimumWorkingSetSize As Integer, ByVal maximumWorkingSetSize As Integer) As Integer
+        Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal process As IntPtr, ByVal minimumWorkingSetSize As IntPtr, ByVal maximumWorkingSetSize As IntPtr) As Integer
 
         Public Shared Sub TrimWorkingSet()
             ' Collecting and then waiting for finalizers frees as much managed memory as possible
@@ -288,7 +288,7 @@ Module AppSettings2
             If Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 ' Passing -1 for both sizes asks Windows to remove as many pages as possible from
                 ' the process working set.
-                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
             End If
         End Sub
     End Class

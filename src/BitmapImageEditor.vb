@@ -58,6 +58,7 @@ Public Class BitmapImageEditor
                                 frmMain.PreviewBox.Image = CType(objectValue, Bitmap)
                             End If
                         End If
+                        dialog.Dispose()
                     End If
                 End If
             End If

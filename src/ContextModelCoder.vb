@@ -110,6 +110,7 @@ Friend Module ContextModelCoder
             index = ((blue And mask) >> shift << 2) Or ((green And mask) >> shift << 1) Or ((red And mask) >> shift)
             parent = node
             node = _nodes(node).Children(index)
+            sibling = 0
 
             ' If the child is missing, try its siblings
             Do While node = 0
@@ -117,7 +118,7 @@ Friend Module ContextModelCoder
                 ' colours unseen by Encode can still reach a leaf.
                 node = _nodes(parent).Children(sibling)
                 sibling += 1
-                If sibling = 8 Then
+                If node = 0 AndAlso sibling = 8 Then
                     ' This is an internal error
                     Return 0
                 End If
@@ -149,12 +150,13 @@ Friend Module ContextModelCoder
             index = ((blue And mask) >> shift << 2) Or ((green And mask) >> shift << 1) Or ((red And mask) >> shift)
             parent = node
             node = _nodes(node).Children(index)
+            sibling = 0
 
             ' If the child is missing, try its siblings
             Do While node = 0
                 node = _nodes(parent).Children(sibling)
                 sibling += 1
-                If sibling = 8 Then
+                If node = 0 AndAlso sibling = 8 Then
                     Return
                 End If
             Loop
@@ -259,10 +261,10 @@ Friend Module ContextModelCoder
                 Loop
 
                 columnOffset -= 3
-            Loop Until columnOffset < 0
+            Loop Until columnOffset <= 0
 
             rowOffset -= stride
-        Loop Until rowOffset < 0
+        Loop Until rowOffset < -1
 
         ' Choose the palette size
         If leafCount <= 16 Then

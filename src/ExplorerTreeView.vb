@@ -44,7 +44,7 @@ Public Class ExplorerTreeView
             ' Read-modify-write of the extended style through GetExtendedStyleMessage and
             ' SetExtendedStyleMessage. TrackSelect and SingleExpand are read only here, so set
             ' them before the handle exists.
-            Dim style As Int32 = ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 29, 0, 0)
+            Dim style As Int32 = ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 45, 0, 0)
             If (TrackSelect) Then
                 style = style Or &H20
             End If
@@ -52,7 +52,7 @@ Public Class ExplorerTreeView
                 style = style Or &H40
             End If
             style = style Or &H4
-            ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 28, 0, style)
+            ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 44, 0, style)
             ExplorerTreeView.NativeMethods.SetWindowTheme(Handle, "explorer", Nothing)
         End If
     End Sub
@@ -72,8 +72,8 @@ Public Class ExplorerTreeView
         ''' nothing there.
         ''' </summary>
         Public Const TvFirst As Int32 = &H1100
-        Public Const SetExtendedStyleMessage As Int32 = &H1100 + 28
-        Public Const GetExtendedStyleMessage As Int32 = &H1100 + 29
+        Public Const SetExtendedStyleMessage As Int32 = &H1100 + 44
+        Public Const GetExtendedStyleMessage As Int32 = &H1100 + 45
 
         Public Const DoubleBufferStyle As Int32 = &H8000
         Public Const ExplorerStyleFlag As Int32 = 4

@@ -99,6 +99,7 @@ Public Class ExtendedPropertyGrid
             itemWidth = CInt(g.MeasureString(item.Label, Me.Font).Width + extraBorder)
             If itemWidth > maxWidth Then maxWidth = itemWidth
         Next
+        g.Dispose()
 
         SetSplitterPosition(maxWidth)
     End Sub

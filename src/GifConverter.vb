@@ -44,7 +44,7 @@ Friend Class GifConverter
             _convertedBitmap.Dispose()
             _convertedBitmap = Nothing
         End If
-        Cursor.Current = Cursors.WaitCursor
+        Cursor.Current = Cursors.Default
     End Sub
 
     Public Function ConvertToIndexed(ByRef source As Bitmap, ByRef colorCount As Integer) As Bitmap

@@ -90,7 +90,8 @@ Public Class GradientLabel
         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
 
         ' LinearGradientBrush throws if the rectangle has zero width or height, so a control
-        ' collapsed to 0 pixels fails here.
+        ' collapsed to 0 pixels paints nothing.
+        If rect.Width = 0 OrElse rect.Height = 0 Then Return
         Dim linearBrush As New LinearGradientBrush(rect, StartColorValue, EndColorValue, GradientModeValue)
         g.FillRectangle(linearBrush, rect)
         linearBrush.Dispose()
@@ -155,6 +156,7 @@ Public Class GradientLabel
         End Get
         Set(ByVal value As Boolean)
             FlatTextEnabled = value
+            Refresh()
         End Set
     End Property
     <Category("Appearance")> _
@@ -164,6 +166,7 @@ Public Class GradientLabel
         End Get
         Set(ByVal value As Boolean)
             gradientTextEnabled = value
+            Refresh()
         End Set
     End Property
     <Category("Appearance")> _
@@ -173,6 +176,7 @@ Public Class GradientLabel
         End Get
         Set(ByVal value As Boolean)
             antiAliasEnabled = value
+            Refresh()
         End Set
     End Property
 
@@ -251,17 +255,19 @@ Public Class GradientLabel
         ' even.
         If Not FlatText Then
             If Not gradientTextEnabled Then
-                gfx.DrawString(Text, Font, New SolidBrush(HighlightColor), CType(CInt(ClientRectangle.Width / 2), Single), CType(CInt(ClientRectangle.Height / 2), Single), format)
+                Using highlightBrush As New SolidBrush(HighlightColor), shadowBrush As New SolidBrush(ShadowColor), foreBrush As New SolidBrush(ForeColor)
+                    gfx.DrawString(Text, Font, highlightBrush, CType(CInt(ClientRectangle.Width / 2), Single), CType(CInt(ClientRectangle.Height / 2), Single), format)
 
-                ' Layers are drawn back to front. Highlight is at +0, shadow at +2, and ForeColor
-                ' is last at +1, so it sits on top between them.
-                gfx.DrawString(Text, Font, New SolidBrush(ShadowColor), CType(CInt(ClientRectangle.Width / 2) + 2, Single), CType(CInt(ClientRectangle.Height / 2) + 2, Single), format)
-                gfx.DrawString(Text, Font, New SolidBrush(ForeColor), CType(CInt(ClientRectangle.Width / 2) + 1, Single), CType(CInt(ClientRectangle.Height / 2) + 1, Single), format)
+                    ' Layers are drawn back to front. Highlight is at +0, shadow at twice TextOffset,
+                    ' and ForeColor is last at TextOffset, so it sits on top between them.
+                    gfx.DrawString(Text, Font, shadowBrush, CType(CInt(ClientRectangle.Width / 2) + 2 * TextOffset, Single), CType(CInt(ClientRectangle.Height / 2) + 2 * TextOffset, Single), format)
+                    gfx.DrawString(Text, Font, foreBrush, CType(CInt(ClientRectangle.Width / 2) + TextOffset, Single), CType(CInt(ClientRectangle.Height / 2) + TextOffset, Single), format)
+                End Using
             Else
                 'Den De Linear Gradient Mode
                 'Horizontal
                 'Setlai De New Rectangle
-                Dim nra As New RectangleF(ClientRectangle.X, CType(CInt(ClientSize.Height / 2), Single), CType(CInt(CType(Len(Text) * Font.Size, Single)), Single), CType(CInt(Font.Size), Single))
+                Dim nra As New RectangleF(ClientRectangle.X, CType(CInt(ClientSize.Height / 2), Single), CType(Math.Max(1, CInt(CType(Len(Text) * Font.Size, Single))), Single), CType(CInt(Font.Size), Single))
                 'Tao Ra De New Gradient Brush
                 Dim nrd As New LinearGradientBrush(nra, HighlightColor, ForeColor, LinearGradientMode.Horizontal)
                 'Draw De Text Len Tren Client Area
@@ -276,7 +282,9 @@ Public Class GradientLabel
             Dim nra As New RectangleF(ClientRectangle.X + 1, ClientRectangle.Y, ClientRectangle.Width, ClientRectangle.Height - 2)
 
             If Not gradientTextEnabled Then
-                gfx.DrawString(Text, Font, New SolidBrush(ForeColor), nra, format)
+                Using foreBrush As New SolidBrush(ForeColor)
+                    gfx.DrawString(Text, Font, foreBrush, nra, format)
+                End Using
             Else
                 ' The gradient spans the layout rectangle, from HighlightColor at the left edge to
                 ' ForeColor at the right.

@@ -179,7 +179,9 @@ Friend NotInheritable Class GraphicsHelper
 	Public Shared Sub DrawOutlineRectangle(graphics As Graphics, x As Integer, y As Integer, width As Integer, height As Integer)
 		' A pen width of 0 draws a one-pixel line at any transform. DrawRectangle covers width + 1
 		' by height + 1 pixels.
-		graphics.DrawRectangle(New Pen(GraphicsHelper.SlateBlueColor, 0.0F), x, y, width, height)
+		Using outlinePen As New Pen(GraphicsHelper.SlateBlueColor, 0.0F)
+			graphics.DrawRectangle(outlinePen, x, y, width, height)
+		End Using
 	End Sub 'DrawOutlineRectangle
 #End Region 'DrawOutlineRectangle
 
@@ -190,7 +192,9 @@ Friend NotInheritable Class GraphicsHelper
 	Public Shared Sub FillWindowEdge(graphics As Graphics, bounds As Rectangle)
 		' The strip is two pixels wide, just left of bounds, with one extra row. For example,
 		' bounds (20, 5, 100, 30) fills x 18–19, y 5–35.
-		graphics.FillRectangle(New SolidBrush(SystemColors.Window), bounds.X - 2, bounds.Y, 2, bounds.Height + 1)
+		Using windowBrush As New SolidBrush(SystemColors.Window)
+			graphics.FillRectangle(windowBrush, bounds.X - 2, bounds.Y, 2, bounds.Height + 1)
+		End Using
 	End Sub 'FillWindowEdge
 #End Region 'FillWindowEdge
 

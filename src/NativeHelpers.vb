@@ -51,9 +51,9 @@ Public Class NativeHelpers
         ' there is no short name to ask for.
         If Environment.OSVersion.Platform = PlatformID.Win32NT Then NativeHelpers.GetShortPathName(str, buffer, buffer.Capacity)
         If buffer.ToString() <> "" Then
-            ' The Replace merges doubled separators when the short folder already ends in one, so
-            ' "C:\" and "a.txt" give "C:\a.txt".
-            Return (buffer.ToString & System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileName(fileName)).Replace("\\", "\")
+            ' Combine adds a separator only when the short folder does not end in one, so "C:\"
+            ' and "a.txt" give "C:\a.txt", and a share's leading "\\" stays.
+            Return System.IO.Path.Combine(buffer.ToString, System.IO.Path.GetFileName(fileName))
         End If
         Return fileName
     End Function

@@ -49,6 +49,7 @@ Partial Public Class PictureBoxEx
     ''' The mode passed here also becomes the stored Mode.
     ''' </summary>
     Public Sub ApplyFitMode(ByVal newMode As FitMode)
+        Me.Mode = newMode
         Me.ApplyLayout(newMode)
     End Sub
 

@@ -244,6 +244,8 @@ Public Class frmAbout
         Next
 
         If (showControls) Then
+            ' The loader thread's Invoke needs the form's window handle.
+            Me.CreateHandle()
             Me._loaderThread = New Thread(AddressOf LoadLibraries)
             Me._loaderThread.Start()
         End If
@@ -429,7 +431,9 @@ Public Class frmAbout
         End Using
         ' draw the @ symbol
         Using brush1 As New LinearGradientBrush(rect, Color.DarkGray, Color.White, LinearGradientMode.Vertical)
-            e.Graphics.DrawString("@", New Font(AppSettings2._menuFontName, 90, FontStyle.Bold), brush1, -15, -28)
+            Using symbolFont As New Font(AppSettings2._menuFontName, 90, FontStyle.Bold)
+                e.Graphics.DrawString("@", symbolFont, brush1, -15, -28)
+            End Using
         End Using
 
         Dim format1 As New StringFormat()
@@ -449,6 +453,7 @@ Public Class frmAbout
             ' family has it.
             If (titleFont.Name = preferredFamily) Then
             Else
+                titleFont.Dispose()
                 titleFont = New Font(AppSettings2._menuFontName, num2, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
             End If
             If (CInt(e.Graphics.MeasureString(MyBase.Text, titleFont).Width) + 10 <= Me.Width) Then
@@ -460,14 +465,18 @@ Public Class frmAbout
                 End If
                 num2 += 2
                 If (num = 0) Then
-                    titleFont = New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                    Dim stepped As New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                    titleFont.Dispose()
+                    titleFont = stepped
                     Exit Do
                 End If
                 num = 1
             Else
                 num2 -= 2
                 If (num = 1) Then
-                    titleFont = New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                    Dim stepped As New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                    titleFont.Dispose()
+                    titleFont = stepped
                     Exit Do
                 End If
                 num = 0

@@ -267,6 +267,7 @@ FontFound:
                 _openButton.DropDownItems.Add(item)
             End If
         Next
+        regKey.Close()
     End Sub
 
 #End Region
@@ -320,7 +321,7 @@ FontFound:
             End If
         Next
         ' 使用临时哈希表将现有项目后移一位
-        Dim mruDictionary As New Hashtable()
+        Dim mruDictionary As New Specialized.OrderedDictionary()
         Dim index As Integer = 1
         For i As Integer = 1 To 15
             Dim testValueName As String = "MRU" & i.ToString
@@ -574,8 +575,7 @@ FontFound:
                 (fileInfo.Extension.ToLower = ".resources" OrElse _
                 fileInfo.Extension.ToLower = ".resx") Then
                 ' 文件存在，并有一个有效的文件扩展名
-                Me.LoadFile(Environment.GetCommandLineArgs()(1))
-                Me.AddMRU(Environment.GetCommandLineArgs()(1))
+                If Me.LoadFile(Environment.GetCommandLineArgs()(1)) Then Me.AddMRU(Environment.GetCommandLineArgs()(1))
             Else
                 ' 指定的文件不存在，或没有一个有效的文件扩展名
                 MessageBox.Show("'" & Environment.GetCommandLineArgs()(1).ToString _
@@ -611,8 +611,8 @@ FontFound:
                        CInt(GetSetting(AppSettings2._resourceName, "设置", "Height", Me.Height.ToString)))
 
             ' 确保窗体不小于最小大小
-            If Me.Width < 400 Then Me.Width = 400
-            If Me.Height < 500 Then Me.Height = 500
+            If formSize.Width < 400 Then formSize.Width = 400
+            If formSize.Height < 500 Then formSize.Height = 500
         End If
 
         Dim formLocation As Point
@@ -682,6 +682,8 @@ FontFound:
             End Select
 
         End If
+        ' 取消关闭时不保存也不清理设置
+        If e.Cancel Then Exit Sub
 
         ' 保存用户选择的语言
         SaveSetting(AppSettings2._resourceName, "设置", "SrcLang", (CType(ComboBox1.SelectedItem, LanguageItem)).ShortId)
@@ -761,7 +763,7 @@ FontFound:
         ByVal filePath As String) As String
         Dim result As String = filePath
         Try
-            result = HttpUtility.UrlDecode( _
+            result = Uri.UnescapeDataString( _
               New Uri(startPath).MakeRelativeUri(New Uri(filePath)).OriginalString)
         Catch
         End Try
@@ -808,7 +810,7 @@ FontFound:
 
     Private Sub cbSearch_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles cbSearch.KeyDown
 
-        Dim categoryIndex As Integer
+        Dim categoryIndex As Integer = -1
         Dim itemIndex As Integer
 
         Select Case e.KeyCode
@@ -816,7 +818,7 @@ FontFound:
             Case Keys.Enter
 
                 Me.FindPropertyGridItem(cbSearch.Text.Trim.ToLower, categoryIndex, itemIndex)
-                _rootGridItem.GridItems.Item(categoryIndex).GridItems.Item(itemIndex).Select()
+                If categoryIndex >= 0 Then _rootGridItem.GridItems.Item(categoryIndex).GridItems.Item(itemIndex).Select()
                 PropertyGrid1.Focus()
                 If Not cbSearch.Items.Contains(cbSearch.Text.Trim) Then
                     cbSearch.Items.Add(cbSearch.Text.Trim)
@@ -1069,8 +1071,7 @@ FontFound:
         OpenDialog.FileName = ""
         OpenDialog.DefaultExt = "resources"
         If OpenDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Me.LoadFile(OpenDialog.FileName)
-            Me.AddMRU(OpenDialog.FileName)
+            If Me.LoadFile(OpenDialog.FileName) Then Me.AddMRU(OpenDialog.FileName)
         End If
     End Sub
 
@@ -1734,7 +1735,7 @@ FontFound:
                 Return False
             End If
 
-            _fileName = Me.MakeRelativePath(Application.StartupPath & "\", SaveDialog.FileName)
+            _fileName = SaveDialog.FileName
             StatusBarPanel1.Text = NativeHelpers.ToShortPath(_fileName)
 
             ' 保存这个文件
@@ -1771,7 +1772,7 @@ FontFound:
 
         Dim extension As String = fileInfo.Extension.ToUpper
         Dim dotIndex As Integer = fileInfo.Name.LastIndexOf(".")
-        Dim baseName As String = fileInfo.Name.Substring(0, dotIndex)
+        Dim baseName As String = fileInfo.Name.Substring(0, If(dotIndex < 0, fileInfo.Name.Length, dotIndex))
 
         Try
 

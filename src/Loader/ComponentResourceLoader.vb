@@ -51,6 +51,8 @@ Public Class ComponentResourceLoader
             While resourceEnum.MoveNext
                 resources.Add(resourceEnum.Key, resourceEnum.Value)
             End While
+            ' Closing the set also closes the resource stream.
+            rs.Close()
             If resources.Count = 0 Then
                 Return
             End If

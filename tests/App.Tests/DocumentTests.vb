@@ -43,10 +43,12 @@ Public Class SavingTests
         Ui.Run(Sub()
                    Dim main As frmMain = Ui.Main()
                    main.LoadFile(TestFiles.ResourceFile("save.resx"))
-                   For Each target As String In {Ui.TempFile("saved.resx"), Ui.TempFile("saved.resources")}
+                   ' A plus sign in the name is kept.
+                   For Each target As String In {Ui.TempFile("saved+1.resx"), Ui.TempFile("saved+1.resources")}
                        IO.File.Delete(target)
                        Ui.Answer(target)
                        main.ToolbarControl1.Items(5).PerformClick()
+                       Assert.True(IO.File.Exists(target))
                        Assert.True(main.LoadFile(target))
                        Assert.Equal({"Bitmap", "Icon", "String"}, Grid.Categories(main))
                        Assert.EndsWith(IO.Path.GetFileName(target), main.Text)
@@ -68,10 +70,13 @@ Public Class SavingTests
                    Grid.Select(main, "Icon", "app")
                    main.ToolbarControl1.Items(8).PerformClick()
                    Dim closing As New ComponentModel.CancelEventArgs()
+                   SaveSetting(AppSettings2._resourceName, "设置", "LastFolder", Ui.TempFile(""))
                    Ui.Answer(DialogResult.Cancel)
                    Ui.Invoke(main, "frmMain_Closing", main, closing)
                    Assert.Equal("您想要保存当前的更改吗？", Ui.Messages.Single())
                    Assert.True(closing.Cancel)
+                   ' The window stays open with its settings.
+                   Assert.Equal(Ui.TempFile(""), GetSetting(AppSettings2._resourceName, "设置", "LastFolder", ""))
                    main.ToolbarControl1.Items(4).PerformClick()
                    Assert.False(DirectCast(Ui.Field(main, "_document"), ResourceDocument).IsDirty)
                    main.LoadFile(file)
@@ -159,6 +164,12 @@ Public Class FindingTests
                    Ui.Invoke(main, "cbSearch_KeyDown", search, New KeyEventArgs(Keys.Enter))
                    Assert.Equal("app", main.PropertyGrid1.SelectedGridItem.Label)
                    Assert.Contains("pp", search.Items.Cast(Of String))
+                   ' Text that matches nothing leaves the selection; with no file open nothing happens.
+                   search.Text = "zzz"
+                   Ui.Invoke(main, "cbSearch_KeyDown", search, New KeyEventArgs(Keys.Enter))
+                   Assert.Equal("app", main.PropertyGrid1.SelectedGridItem.Label)
+                   main.ToolbarControl1.Items(3).PerformClick()
+                   Ui.Invoke(main, "cbSearch_KeyDown", search, New KeyEventArgs(Keys.Enter))
                End Sub)
     End Sub
 

@@ -28,6 +28,32 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub GifKeepsEveryRowAndFindsAColourItDidNotSee()
+        Ui.Run(Sub()
+                   ' The first row's colours are in the palette.
+                   Dim picture As New Bitmap(2, 2, Imaging.PixelFormat.Format24bppRgb)
+                   picture.SetPixel(0, 0, Color.Red) : picture.SetPixel(1, 0, Color.White)
+                   ' Kept out of the folder the file dialogs list: Mono's thumbnail thread can deadlock a closing dialog.
+                   Dim target As String = IO.Path.Combine(IO.Directory.CreateDirectory(Ui.TempFile("quantized")).FullName, "rows.gif")
+                   Call New GifConverter().SaveAsGif(target, picture, 256, False)
+                   Using exported As New Bitmap(target)
+                       Assert.Equal(Color.Red.ToArgb(), exported.GetPixel(0, 0).ToArgb())
+                       Assert.Equal(Color.White.ToArgb(), exported.GetPixel(1, 0).ToArgb())
+                       Assert.Equal(Color.Black.ToArgb(), exported.GetPixel(0, 1).ToArgb())
+                   End Using
+                   ' One row; grey falls back through white's branch at every level below the first.
+                   Dim row As New Bitmap(2, 1, Imaging.PixelFormat.Format24bppRgb)
+                   row.SetPixel(1, 0, Color.White)
+                   Dim indexed As Bitmap = New GifConverter().ConvertToIndexed(row, 256)
+                   Assert.Equal(Color.White.ToArgb(), indexed.Palette.Entries(ContextModelCoder.DecodeByte(128, 128, 128)).ToArgb())
+                   Dim red, green, blue As Byte
+                   red = 128 : green = 128 : blue = 128
+                   ContextModelCoder.DecodeBytes(red, green, blue)
+                   Assert.Equal({255, 255, 255}, {CInt(red), CInt(green), CInt(blue)})
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ExportsImageListAsGifAndPng()
         Ui.Run(Sub()
                    Dim main As frmMain = Ui.Main()

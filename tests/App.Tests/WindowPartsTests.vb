@@ -75,6 +75,14 @@ Public Class WindowPartsTests
                        label.DrawToBitmap(picture, New Rectangle(0, 0, 100, 20))
                        Assert.True(picture.GetPixel(5, 10).B > picture.GetPixel(5, 10).R)
                        Assert.True(picture.GetPixel(90, 10).R < picture.GetPixel(10, 10).R)
+                       ' Gradient text with no text, and a label shrunk to no width, still paint.
+                       label.FlatText = False
+                       label.GradientText = True
+                       label.DrawToBitmap(picture, New Rectangle(0, 0, 100, 20))
+                       label.Width = 0
+                       Using g As Graphics = Graphics.FromImage(picture)
+                           Ui.Invoke(label, "OnPaintBackground", New PaintEventArgs(g, Rectangle.Empty))
+                       End Using
                    End Using
                End Sub)
     End Sub
