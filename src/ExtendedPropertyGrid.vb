@@ -114,27 +114,27 @@ Public Class ExtendedPropertyGrid
         Else
             Dim toolColors As New ColorTable2()
             toolColors.UseSystemColors = False
-            toolColors.color_2 = frmMain.BlendColors(Me.BackColor, System.Drawing.Color.Gray, 50)
-            toolColors.color_3 = ControlPaint.Light(BackColor)
-            toolColors.color_4 = BackColor
-            toolColors.color_5 = frmMain.BlendColors(Me.BackColor, toolColors.color_2, 100)
-            toolColors.color_11 = Me.BackColor
-            toolColors.color_12 = Me.BackColor
-            toolColors.color_9 = Me.BackColor
-            toolColors.color_8 = toolColors.color_5
-            toolColors.color_10 = toolColors.color_2
-            toolColors.color_0 = toolColors.color_5
-            toolColors.color_1 = toolColors.color_3
-            toolColors.color_6 = toolColors.color_5
-            toolColors.color_7 = toolColors.color_4
-            toolColors.color_14 = toolColors.color_2
-            toolColors.color_17 = toolColors.color_5
-            toolColors.color_13 = toolColors.color_3
-            toolColors.color_18 = toolColors.color_3
-            toolColors.color_19 = toolColors.color_4
-            toolColors.color_20 = toolColors.color_5
-            toolColors.color_21 = toolColors.color_11
-            toolColors.color_22 = toolColors.color_12
+            toolColors.BorderColor = frmMain.BlendColors(Me.BackColor, System.Drawing.Color.Gray, 50)
+            toolColors.GradientBeginColor = ControlPaint.Light(BackColor)
+            toolColors.GradientMiddleColor = BackColor
+            toolColors.GradientEndColor = frmMain.BlendColors(Me.BackColor, toolColors.BorderColor, 100)
+            toolColors.StatusStripBeginColor = Me.BackColor
+            toolColors.StatusStripEndColor = Me.BackColor
+            toolColors.ImageMarginBeginColor = Me.BackColor
+            toolColors.ImageMarginEndColor = toolColors.GradientEndColor
+            toolColors.MenuBorderColor = toolColors.BorderColor
+            toolColors.SeparatorDarkColor = toolColors.GradientEndColor
+            toolColors.ImageMarginMiddleColor = toolColors.GradientBeginColor
+            toolColors.MenuStripEndColor = toolColors.GradientEndColor
+            toolColors.MenuStripBeginColor = toolColors.GradientMiddleColor
+            toolColors.SelectedBorderColor = toolColors.BorderColor
+            toolColors.PressedBorderColor = toolColors.GradientEndColor
+            toolColors.DropDownBackgroundColor = toolColors.GradientBeginColor
+            toolColors.PressedGradientBeginColor = toolColors.GradientBeginColor
+            toolColors.PressedGradientMiddleColor = toolColors.GradientMiddleColor
+            toolColors.PressedGradientEndColor = toolColors.GradientEndColor
+            toolColors.ContentPanelBeginColor = toolColors.StatusStripBeginColor
+            toolColors.ContentPanelEndColor = toolColors.StatusStripEndColor
 
             _gridToolStrip.Renderer = New ToolStripProfessionalRenderer(toolColors)
         End If
