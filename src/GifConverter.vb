@@ -8,8 +8,8 @@ Friend Class GifConverter
     Private _pixelHandle As GCHandle
     Private _pixelPointer As IntPtr
 
-    Private Declare Function GdipBitmapLockBits Lib "gdiplus.dll" (ByVal bitmap As IntPtr, ByRef GpRect As GdipRect, ByVal lFlags As ImageLockMode, ByVal lFormat As PixelFormat, ByRef locketBitmapData As BitmapLockData) As Integer
-    Private Declare Function GdipBitmapUnlockBits Lib "gdiplus.dll" (ByVal bitmap As IntPtr, ByRef locketBitmapData As BitmapLockData) As Integer
+    Private Declare Function GdipBitmapLockBits Lib "gdiplus.dll" (ByVal bitmap As IntPtr, ByRef GpRect As GdipRect, ByVal lFlags As ImageLockMode, ByVal lFormat As PixelFormat, ByRef lockedBitmapData As BitmapLockData) As Integer
+    Private Declare Function GdipBitmapUnlockBits Lib "gdiplus.dll" (ByVal bitmap As IntPtr, ByRef lockedBitmapData As BitmapLockData) As Integer
 
     Public Structure BitmapLockData
         Public Width As Integer
@@ -36,7 +36,7 @@ Friend Class GifConverter
             _paletteSize = CByte(colorCount)
             If transparent Then
                 Dim palette As ColorPalette = _convertedBitmap.Palette
-                palette.Entries(CInt(_transparentIndex)) = Color.FromArgb(0, palette.Entries(CInt(_transparentIndex)))
+                palette.Entries(_transparentIndex) = Color.FromArgb(0, palette.Entries(_transparentIndex))
                 _convertedBitmap.Palette = palette
             End If
 
@@ -69,7 +69,7 @@ Friend Class GifConverter
                 lockData.Height = height
                 lockData.Width = width
                 lockData.Stride = stride
-                lockData.PixelFormat = 137224
+                lockData.PixelFormat = PixelFormat.Format24bppRgb
 
                 Dim nativeImageField As System.Reflection.FieldInfo = GetType(Bitmap).GetField("nativeImage", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)
                 ' Mono keeps the handle in Image's internal field nativeObject.
@@ -79,7 +79,7 @@ Friend Class GifConverter
                 Dim bufferPointer As IntPtr = bufferHandle.AddrOfPinnedObject()
                 lockData.Scan0 = bufferPointer
                 GdipBitmapLockBits(nativeImage, lockRect, ImageLockMode.UserInputBuffer Or ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb, lockData)
-                ContextModelCoder.Encode(stride, height, padding, rgbBuffer, colorCount, 8)
+                OctreeQuantizer.Quantize(stride, height, padding, rgbBuffer, colorCount, 8)
                 GdipBitmapUnlockBits(nativeImage, lockData)
                 bufferHandle.Free()
 
@@ -90,7 +90,7 @@ Friend Class GifConverter
                 targetIndex = (width + indexedPadding) * height - 1 - indexedPadding
                 Do While sourceOffset >= -1
                     For index = stride - padding To 1 Step -3
-                        Me._indexedPixels(targetIndex) = ContextModelCoder.DecodeByte(rgbBuffer(index + sourceOffset - 2), _
+                        Me._indexedPixels(targetIndex) = OctreeQuantizer.FindPaletteIndex(rgbBuffer(index + sourceOffset - 2), _
                         rgbBuffer(index + sourceOffset - 1), rgbBuffer(index + sourceOffset))
                         targetIndex -= 1
                     Next
@@ -104,12 +104,10 @@ Friend Class GifConverter
                 (width + 3) And -4, PixelFormat.Format8bppIndexed, _
                 Me._pixelPointer)
                 Dim palette As ColorPalette = indexedBitmap.Palette
-                colorCount = ContextModelCoder.SymbolCount
+                colorCount = OctreeQuantizer.HighestPaletteIndex
                 For index = 0 To colorCount
-                    ContextModelCoder.GetSymbol(index, blue, green, red)
-                    palette.Entries(index) = Color.FromArgb(255, _
-                    CInt(red), CInt(green), _
-                    CInt(blue))
+                    OctreeQuantizer.GetPaletteColor(index, blue, green, red)
+                    palette.Entries(index) = Color.FromArgb(255, red, green, blue)
                 Next
                 indexedBitmap.Palette = palette
                 Return indexedBitmap

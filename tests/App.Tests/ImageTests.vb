@@ -45,10 +45,10 @@ Public Class ImageTests
                    Dim row As New Bitmap(2, 1, Imaging.PixelFormat.Format24bppRgb)
                    row.SetPixel(1, 0, Color.White)
                    Dim indexed As Bitmap = New GifConverter().ConvertToIndexed(row, 256)
-                   Assert.Equal(Color.White.ToArgb(), indexed.Palette.Entries(ContextModelCoder.DecodeByte(128, 128, 128)).ToArgb())
+                   Assert.Equal(Color.White.ToArgb(), indexed.Palette.Entries(OctreeQuantizer.FindPaletteIndex(128, 128, 128)).ToArgb())
                    Dim red, green, blue As Byte
                    red = 128 : green = 128 : blue = 128
-                   ContextModelCoder.DecodeBytes(red, green, blue)
+                   OctreeQuantizer.FindPaletteColor(red, green, blue)
                    Assert.Equal({255, 255, 255}, {CInt(red), CInt(green), CInt(blue)})
                End Sub)
     End Sub

@@ -1,10 +1,10 @@
 ''' <summary>
 ''' Octree quantization.
 ''' </summary>
-Friend Module ContextModelCoder
+Friend Module OctreeQuantizer
     ''' <summary>
-    ''' All state is module-wide, so one Encode's tree and palette serve every later lookup until
-    ''' Initialize or Encode runs again.
+    ''' All state is module-wide, so one Quantize's tree and palette serve every later lookup until
+    ''' Initialize or Quantize runs again.
     ''' </summary>
     Private _nodeCount As Integer
     ''' <summary>
@@ -13,15 +13,15 @@ Friend Module ContextModelCoder
     ''' </summary>
     Private _freeList As Integer
     Private _paletteIndex As Integer
-    Private _nodes As ModelNode()
+    Private _nodes As OctreeNode()
     Private _palette As PaletteEntry()
 
     ''' <summary>
     ''' Highest color index in the palette.
     ''' </summary>
-    Public ReadOnly Property SymbolCount() As Integer
+    Public ReadOnly Property HighestPaletteIndex() As Integer
         Get
-            ' Leaves minus one after Encode; for example 10 leaves give 9, on a 16-entry palette.
+            ' Leaves minus one after Quantize; for example 10 leaves give 9, on a 16-entry palette.
             Return _paletteIndex
         End Get
     End Property
@@ -94,7 +94,7 @@ Friend Module ContextModelCoder
     End Sub
 
     ' Search for color
-    Public Function DecodeByte(ByVal red As Byte, ByVal green As Byte, ByVal blue As Byte) As Byte
+    Public Function FindPaletteIndex(ByVal red As Byte, ByVal green As Byte, ByVal blue As Byte) As Byte
         Dim depth As Integer
         Dim sibling As Integer
         Dim parent As Integer
@@ -115,7 +115,7 @@ Friend Module ContextModelCoder
             ' If the child is missing, try its siblings
             Do While node = 0
                 ' A missing branch falls back to the first existing child in slot order, so
-                ' colours unseen by Encode can still reach a leaf.
+                ' colours unseen by Quantize can still reach a leaf.
                 node = _nodes(parent).Children(sibling)
                 sibling += 1
                 If node = 0 AndAlso sibling = 8 Then
@@ -129,13 +129,13 @@ Friend Module ContextModelCoder
         Loop Until _nodes(node).IsLeaf
 
         ' If found, return the color
-        Return CByte(_nodes(node).SymbolIndex)
+        Return CByte(_nodes(node).PaletteIndex)
     End Function
 
     ''' <summary>
     ''' Replaces a color by its palette color.
     ''' </summary>
-    Public Sub DecodeBytes(ByRef red As Byte, ByRef green As Byte, ByRef blue As Byte)
+    Public Sub FindPaletteColor(ByRef red As Byte, ByRef green As Byte, ByRef blue As Byte)
         Dim depth As Integer
         Dim sibling As Integer
         Dim parent As Integer
@@ -166,7 +166,7 @@ Friend Module ContextModelCoder
         Loop Until _nodes(node).IsLeaf
 
         ' If found, return the color
-        index = _nodes(node).SymbolIndex
+        index = _nodes(node).PaletteIndex
 
         red = _palette(index).Red
         green = _palette(index).Green
@@ -237,7 +237,7 @@ Friend Module ContextModelCoder
     ''' <summary>
     ''' Quantizes and writes image indexes.
     ''' </summary>
-    Public Sub Encode(ByVal stride As Integer, ByVal height As Integer, ByVal padding As Integer, ByRef pixels() As Byte, Optional ByVal maxColors As Integer = 236, Optional ByVal maxLevel As Integer = 6)
+    Public Sub Quantize(ByVal stride As Integer, ByVal height As Integer, ByVal padding As Integer, ByRef pixels() As Byte, Optional ByVal maxColors As Integer = 236, Optional ByVal maxLevel As Integer = 6)
 
         Dim leafCount As Integer
         Dim rowOffset As Integer
@@ -278,7 +278,7 @@ Friend Module ContextModelCoder
 
         ' Start from the root node
         rootIndex = 1
-        ' Depth-first in child-slot order; SymbolIndex is set here, so lookups need Encode first.
+        ' Depth-first in child-slot order; PaletteIndex is set here, so lookups need Quantize first.
         BuildPalette(_nodes, _palette, _paletteIndex, rootIndex)
 
         ' Adjust our color index to a 0 based index
@@ -331,7 +331,7 @@ Friend Module ContextModelCoder
     ''' <summary>
     ''' Returns the palette color at an index.
     ''' </summary>
-    Public Sub GetSymbol(ByVal index As Integer, ByRef red As Byte, ByRef green As Byte, ByRef blue As Byte)
+    Public Sub GetPaletteColor(ByVal index As Integer, ByRef red As Byte, ByRef green As Byte, ByRef blue As Byte)
         red = _palette(index).Red
         green = _palette(index).Green
         blue = _palette(index).Blue
@@ -358,7 +358,7 @@ Friend Module ContextModelCoder
     End Sub
 
     ' Convert the nodes in the octree to a palette
-    Private Sub BuildPalette(ByRef nodes() As ModelNode, ByRef palette() As PaletteEntry, ByRef paletteIndex As Integer, ByRef nodeIndex As Integer)
+    Private Sub BuildPalette(ByRef nodes() As OctreeNode, ByRef palette() As PaletteEntry, ByRef paletteIndex As Integer, ByRef nodeIndex As Integer)
 
         If nodes(nodeIndex).IsLeaf Then
             Dim count As Integer
@@ -369,7 +369,7 @@ Friend Module ContextModelCoder
                 palette(paletteIndex).Red = CByte(.SumRed \ count)
                 palette(paletteIndex).Green = CByte(.SumGreen \ count)
                 palette(paletteIndex).Blue = CByte(.SumBlue \ count)
-                .SymbolIndex = paletteIndex
+                .PaletteIndex = paletteIndex
                 paletteIndex += 1
             End With
         Else
@@ -387,7 +387,7 @@ Friend Module ContextModelCoder
     ''' <summary>
     ''' Octree node.
     ''' </summary>
-    Private Structure ModelNode
+    Private Structure OctreeNode
         Public IsLeaf As Boolean
 
         Public IsQueued As Boolean
@@ -408,9 +408,9 @@ Friend Module ContextModelCoder
         ''' </summary>
         Public NextFree As Integer
 
-        Public SymbolIndex As Integer
+        Public PaletteIndex As Integer
 
-    End Structure 'ModelNode
+    End Structure 'OctreeNode
 
     ''' <summary>
     ''' Color entry.
@@ -422,4 +422,4 @@ Friend Module ContextModelCoder
         Public Reserved As Byte
     End Structure 'PaletteEntry
 
-End Module 'ContextModelCoder
+End Module 'OctreeQuantizer
