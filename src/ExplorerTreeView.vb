@@ -21,10 +21,10 @@ Public Class ExplorerTreeView
         Get
             Dim params As CreateParams = MyBase.CreateParams
             ' CreateParams is read when the handle is created, so _skipDoubleBuffer must be set
-            ' before that; the added bit is the DoubleBufferStyle value.
+            ' before that.
             If Not _skipDoubleBuffer Then
                 If AppSettings2._isWindowsVistaOrLater Then
-                    params.Style = params.Style Or &H8000
+                    params.Style = params.Style Or NativeMethods.DoubleBufferStyle
                 End If
             End If
             Return params
@@ -41,19 +41,18 @@ Public Class ExplorerTreeView
             prop.SetValue(Me, True, Nothing)
         Else
             ShowLines = False
-            ' Read-modify-write of the extended style through GetExtendedStyleMessage and
-            ' SetExtendedStyleMessage. TrackSelect and SingleExpand are read only here, so set
-            ' them before the handle exists.
-            Dim style As Int32 = ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 45, 0, 0)
+            ' Read-modify-write of the extended style. TrackSelect and SingleExpand are read only
+            ' here, so set them before the handle exists.
+            Dim style As Int32 = NativeMethods.SendMessage(Handle, NativeMethods.GetExtendedStyleMessage, 0, 0)
             If (TrackSelect) Then
-                style = style Or &H20
+                style = style Or NativeMethods.TrackSelectFlag
             End If
             If (SingleExpand) Then
-                style = style Or &H40
+                style = style Or NativeMethods.SingleExpandFlag
             End If
-            style = style Or &H4
-            ExplorerTreeView.NativeMethods.SendMessage(Handle, &H1100 + 44, 0, style)
-            ExplorerTreeView.NativeMethods.SetWindowTheme(Handle, "explorer", Nothing)
+            style = style Or NativeMethods.ExplorerStyleFlag
+            NativeMethods.SendMessage(Handle, NativeMethods.SetExtendedStyleMessage, 0, style)
+            NativeMethods.SetWindowTheme(Handle, "explorer", Nothing)
         End If
     End Sub
 
@@ -67,13 +66,9 @@ Public Class ExplorerTreeView
 
     Public Class NativeMethods
 
-        ''' <summary>
-        ''' The code above uses literal values, not these constants, so editing a constant changes
-        ''' nothing there.
-        ''' </summary>
         Public Const TvFirst As Int32 = &H1100
-        Public Const SetExtendedStyleMessage As Int32 = &H1100 + 44
-        Public Const GetExtendedStyleMessage As Int32 = &H1100 + 45
+        Public Const SetExtendedStyleMessage As Int32 = TvFirst + 44
+        Public Const GetExtendedStyleMessage As Int32 = TvFirst + 45
 
         Public Const DoubleBufferStyle As Int32 = &H8000
         Public Const ExplorerStyleFlag As Int32 = 4
