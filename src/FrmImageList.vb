@@ -13,11 +13,11 @@ Public Class frmImageList
     ''' be serializable or Serialize throws. The 1000-byte capacity only presizes the stream, which
     ''' grows as needed.
     ''' </summary>
-    Public Function DeepClone(ByVal object1 As Object) As Object
+    Public Function DeepClone(ByVal source As Object) As Object
         Dim objMemStream As New System.IO.MemoryStream(1000)
         Dim objBinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
-        objBinaryFormatter.Serialize(objMemStream, object1)
+        objBinaryFormatter.Serialize(objMemStream, source)
         ' Rewind the stream to the start, or Deserialize would begin reading at the end of the
         ' written data.
         objMemStream.Seek(0, System.IO.SeekOrigin.Begin)

@@ -83,21 +83,21 @@ Public Class NativeHelpers
     ''' overflow CByte. Alpha is always 255. With amount 128, red 255 and 0 gives 128.
     ''' </summary>
     Friend Shared Function BlendColors(ByVal firstColor As Color, ByVal secondColor As Color, ByVal amount As Integer) As Color
-        Dim color2 As Color = Color.FromArgb(&HFF, firstColor)
-        Dim color3 As Color = Color.FromArgb(&HFF, secondColor)
-        Dim red1 As Single = color2.R
-        Dim green1 As Single = color2.G
-        Dim blue1 As Single = color2.B
-        Dim red2 As Single = color3.R
-        Dim green2 As Single = color3.G
-        Dim blue2 As Single = color3.B
-        Dim redValue As Single = (red1 * amount) / 255.0! + (red2 * CSng(CDbl(255 - amount) / 255))
-        Dim num As Byte = CByte(Math.Round(CDbl(redValue)))
-        Dim greenValue As Single = (green1 * amount) / 255.0! + (green2 * CSng(CDbl(255 - amount) / 255))
-        Dim num2 As Byte = CByte(Math.Round(CDbl(greenValue)))
-        Dim blueValue As Single = (blue1 * amount) / 255.0! + (blue2 * CSng(CDbl(255 - amount) / 255))
-        Dim num3 As Byte = CByte(Math.Round(CDbl(blueValue)))
-        Return Color.FromArgb(&HFF, CInt(num), CInt(num2), CInt(num3))
+        Dim opaqueFirst As Color = Color.FromArgb(&HFF, firstColor)
+        Dim opaqueSecond As Color = Color.FromArgb(&HFF, secondColor)
+        Dim red1 As Single = opaqueFirst.R
+        Dim green1 As Single = opaqueFirst.G
+        Dim blue1 As Single = opaqueFirst.B
+        Dim red2 As Single = opaqueSecond.R
+        Dim green2 As Single = opaqueSecond.G
+        Dim blue2 As Single = opaqueSecond.B
+        Dim redValue As Single = (red1 * amount) / 255.0! + (red2 * CSng((255 - amount) / 255))
+        Dim red As Byte = CByte(Math.Round(redValue))
+        Dim greenValue As Single = (green1 * amount) / 255.0! + (green2 * CSng((255 - amount) / 255))
+        Dim green As Byte = CByte(Math.Round(greenValue))
+        Dim blueValue As Single = (blue1 * amount) / 255.0! + (blue2 * CSng((255 - amount) / 255))
+        Dim blue As Byte = CByte(Math.Round(blueValue))
+        Return Color.FromArgb(&HFF, red, green, blue)
     End Function
 
 End Class

@@ -69,8 +69,8 @@ Partial Public Class PictureBoxEx
         End If
         Me.isApplying = True
         Me.Visible = False
-        Dim num As Integer = Me.pictureBox1.Image.Width
-        Dim num2 As Integer = Me.pictureBox1.Image.Height
+        Dim imageWidth As Integer = Me.pictureBox1.Image.Width
+        Dim imageHeight As Integer = Me.pictureBox1.Image.Height
         Dim width As Integer = MyBase.Parent.Width
         Dim height As Integer = MyBase.Parent.Height
         Me.Mode = newMode
@@ -81,21 +81,21 @@ Partial Public Class PictureBoxEx
 
                 Me.Dock = DockStyle.Fill
                 Me.pictureBox1.Dock = DockStyle.None
-                Me.pictureBox1.Size = New Size(num, num2)
+                Me.pictureBox1.Size = New Size(imageWidth, imageHeight)
                 Me.pictureBox1.SizeMode = PictureBoxSizeMode.CenterImage
                 Me.BackColor = MyBase.Parent.BackColor
                 ' With a 400-wide parent and a 300-wide image, Left is 50. Larger images are
                 ' pinned at 0 and reached by scrolling.
-                Dim num3 As Integer = CInt(Math.Round(CDbl((width - num) / 2)))
-                Dim num4 As Integer = CInt(Math.Round(CDbl((height - num2) / 2)))
-                If num3 >= 0 Then
-                    Me.pictureBox1.Left = num3
+                Dim imageLeft As Integer = CInt(Math.Round((width - imageWidth) / 2))
+                Dim imageTop As Integer = CInt(Math.Round((height - imageHeight) / 2))
+                If imageLeft >= 0 Then
+                    Me.pictureBox1.Left = imageLeft
                 Else
                     Me.pictureBox1.Left = 0
                 End If
 
-                If num4 >= 0 Then
-                    Me.pictureBox1.Top = num4
+                If imageTop >= 0 Then
+                    Me.pictureBox1.Top = imageTop
                 Else
                     Me.pictureBox1.Top = 0
                 End If
@@ -112,44 +112,44 @@ Partial Public Class PictureBoxEx
             Case FitMode.Fit
                 Me.Dock = DockStyle.None
                 Me.pictureBox1.Dock = DockStyle.None
-                Dim fitSize As New Size(num, num2)
-                Dim num5 As Double
+                Dim fitSize As New Size(imageWidth, imageHeight)
+                Dim ratio As Double
                 If fitSize.Width > width Then
-                    num5 = CDbl(num) / CDbl(width)
-                    fitSize = New Size(width, CInt(Math.Round(CDbl(num2) / num5)))
+                    ratio = imageWidth / width
+                    fitSize = New Size(width, CInt(Math.Round(imageHeight / ratio)))
                 End If
                 If fitSize.Height > height Then
                     ' The ratio uses the original image size, so both steps stay proportional.
-                    num5 = CDbl(num2) / CDbl(height)
-                    fitSize = New Size(CInt(Math.Round(CDbl(num) / num5)), height)
+                    ratio = imageHeight / height
+                    fitSize = New Size(CInt(Math.Round(imageWidth / ratio)), height)
                 End If
                 Me.Size = fitSize
                 Me.pictureBox1.Size = New Size(Me.Width, Me.Height)
                 Me.pictureBox1.SizeMode = PictureBoxSizeMode.StretchImage
                 Me.Dock = DockStyle.Fill
-                Dim num6 As Integer = CInt(Math.Round(CDbl((width - Me.pictureBox1.Width) / 2)))
-                Dim num7 As Integer = CInt(Math.Round(CDbl((height - Me.pictureBox1.Height) / 2)))
-                If num6 >= 0 OrElse num7 >= 0 Then
+                Dim fitLeft As Integer = CInt(Math.Round((width - Me.pictureBox1.Width) / 2))
+                Dim fitTop As Integer = CInt(Math.Round((height - Me.pictureBox1.Height) / 2))
+                If fitLeft >= 0 OrElse fitTop >= 0 Then
                     Me.BackColor = MyBase.Parent.BackColor
-                    If num6 >= 0 Then
-                        Me.pictureBox1.Left = num6
+                    If fitLeft >= 0 Then
+                        Me.pictureBox1.Left = fitLeft
                     End If
-                    If num7 >= 0 Then
-                        Me.pictureBox1.Top = num7
+                    If fitTop >= 0 Then
+                        Me.pictureBox1.Top = fitTop
                     End If
                 End If
                 Exit Select
         End Select
         ' The control is centred in its parent, with the offset clamped at 0.
-        Dim num8 As Integer = CInt(Math.Round(CDbl((width - Me.Width) / 2)))
-        Dim num9 As Integer = CInt(Math.Round(CDbl((height - Me.Height) / 2)))
-        If num8 < 0 Then
-            num8 = 0
+        Dim boxLeft As Integer = CInt(Math.Round((width - Me.Width) / 2))
+        Dim boxTop As Integer = CInt(Math.Round((height - Me.Height) / 2))
+        If boxLeft < 0 Then
+            boxLeft = 0
         End If
-        If num9 < 0 Then
-            num9 = 0
+        If boxTop < 0 Then
+            boxTop = 0
         End If
-        Location = New Point(num8, num9)
+        Location = New Point(boxLeft, boxTop)
         Visible = True
         Me.isApplying = False
     End Sub
