@@ -9,37 +9,37 @@ Public Class MenuRenderer
     Protected Overrides Sub OnRenderMenuItemBackground(ByVal e As ToolStripItemRenderEventArgs)
         If e.Item.Enabled Then
 
-            Dim rectangle1 As System.Drawing.Rectangle
-            Dim linearGradientBrush1 As System.Drawing.Drawing2D.LinearGradientBrush = Nothing
+            Dim itemBounds As System.Drawing.Rectangle
+            Dim gradientBrush As System.Drawing.Drawing2D.LinearGradientBrush = Nothing
             If Not e.Item.IsOnDropDown Then
                 If CType(e.Item, ToolStripMenuItem).DropDown.Visible Then
-                    rectangle1 = New Rectangle(1 + 1, 1 + 1, e.Item.Width - 2 - 1 - 1, e.Item.Height - 2 - 1 - 1)
-                    linearGradientBrush1 = New System.Drawing.Drawing2D.LinearGradientBrush(rectangle1, Me.ColorTable.MenuItemPressedGradientBegin, Me.ColorTable.MenuItemPressedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
-                    e.Graphics.FillRectangle(linearGradientBrush1, rectangle1)
-                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle1.Left - 1, rectangle1.Top - 1, rectangle1.Width + 1, rectangle1.Height + 1, 2 * 2, Me.ColorTable.MenuItemBorder)
-                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle1.Left - 2, rectangle1.Top - 2, rectangle1.Width + 3, rectangle1.Height + 3, 2 * 2, Color.White)
+                    itemBounds = New Rectangle(2, 2, e.Item.Width - 4, e.Item.Height - 4)
+                    gradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(itemBounds, Me.ColorTable.MenuItemPressedGradientBegin, Me.ColorTable.MenuItemPressedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+                    e.Graphics.FillRectangle(gradientBrush, itemBounds)
+                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, itemBounds.Left - 1, itemBounds.Top - 1, itemBounds.Width + 1, itemBounds.Height + 1, 4, Me.ColorTable.MenuItemBorder)
+                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, itemBounds.Left - 2, itemBounds.Top - 2, itemBounds.Width + 3, itemBounds.Height + 3, 4, Color.White)
                 Else
                     If e.Item.Selected Then
-                        rectangle1 = New Rectangle(0 + 1 + 1, 0 + 1 + 1, e.Item.Width - 0 - 1 - 1 - 1 - 1, e.Item.Height - 0 - 1 - 1 - 1 - 1)
-                        linearGradientBrush1 = New System.Drawing.Drawing2D.LinearGradientBrush(rectangle1, Me.ColorTable.MenuItemSelectedGradientBegin, Me.ColorTable.MenuItemSelectedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
-                        e.Graphics.FillRectangle(linearGradientBrush1, rectangle1)
+                        itemBounds = New Rectangle(2, 2, e.Item.Width - 4, e.Item.Height - 4)
+                        gradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(itemBounds, Me.ColorTable.MenuItemSelectedGradientBegin, Me.ColorTable.MenuItemSelectedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+                        e.Graphics.FillRectangle(gradientBrush, itemBounds)
 
-                        RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle1.Left - 1, rectangle1.Top - 1, rectangle1.Width + 1, rectangle1.Height + 1, 2 * 2, Me.ColorTable.MenuItemBorder)
-                        RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle1.Left - 2, rectangle1.Top - 2, rectangle1.Width + 3, rectangle1.Height + 3, 2 * 2, Color.White)
+                        RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, itemBounds.Left - 1, itemBounds.Top - 1, itemBounds.Width + 1, itemBounds.Height + 1, 4, Me.ColorTable.MenuItemBorder)
+                        RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, itemBounds.Left - 2, itemBounds.Top - 2, itemBounds.Width + 3, itemBounds.Height + 3, 4, Color.White)
                     End If
                 End If
             Else
                 If e.Item.IsOnDropDown AndAlso e.Item.Selected Then
-                    Dim rectangle As New System.Drawing.Rectangle(1 + 1 + 1 + 1, 0 + 1 + 1, e.Item.Width - 4 - 1 - 1 - 1, e.Item.Height - 1 - 1 - 1)
-                    linearGradientBrush1 = New System.Drawing.Drawing2D.LinearGradientBrush(rectangle, Me.ColorTable.MenuItemSelectedGradientBegin, Me.ColorTable.MenuItemSelectedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
-                    e.Graphics.FillRectangle(linearGradientBrush1, rectangle)
+                    Dim rectangle As New System.Drawing.Rectangle(4, 2, e.Item.Width - 7, e.Item.Height - 3)
+                    gradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(rectangle, Me.ColorTable.MenuItemSelectedGradientBegin, Me.ColorTable.MenuItemSelectedGradientEnd, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+                    e.Graphics.FillRectangle(gradientBrush, rectangle)
 
-                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle.Left - 1, rectangle.Top - 1, rectangle.Width + 1, rectangle.Height + 1, 2 * 3, Me.ColorTable.MenuItemBorder)
+                    RoundedBoxDrawer.DrawRoundedOutline(e.Graphics, rectangle.Left - 1, rectangle.Top - 1, rectangle.Width + 1, rectangle.Height + 1, 6, Me.ColorTable.MenuItemBorder)
                 End If
             End If
 
-            If linearGradientBrush1 IsNot Nothing Then
-                linearGradientBrush1.Dispose()
+            If gradientBrush IsNot Nothing Then
+                gradientBrush.Dispose()
             End If
         End If
     End Sub
