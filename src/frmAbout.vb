@@ -274,8 +274,7 @@ Public Class frmAbout
             Dim g As Graphics = Graphics.FromHwnd(Me.Handle)
             ' The cut-corner region uses fixed pixel offsets, so it is applied only at 96 DPI on
             ' both axes.
-            If (Not (g.DpiX = 96.0!)) OrElse (Not (g.DpiY = 96.0!)) Then
-            Else
+            If g.DpiX = 96.0! AndAlso g.DpiY = 96.0! Then
                 Dim gp As New GraphicsPath()
                 With gp
                     .AddLine(2, 0, Me.Width - 3, 0)
@@ -370,8 +369,7 @@ Public Class frmAbout
                 If AppSettings.Version <> "v2f" Then
                     node = TreeView1.Nodes.Add("OSFLV Player (player.swf)")
                     node.Nodes.Add("http://www.osflv.com/")
-                    If AppSettings.Version = "v3s" Then
-                    Else
+                    If AppSettings.Version <> "v3s" Then
                         node = Me.TreeView1.Nodes.Add("WinRAR (UnRAR.dll)")
                         node.Nodes.Add("http://www.rarlab.com/")
                         node = Me.TreeView1.Nodes.Add("Artistic Style (astyle.exe)")
@@ -430,16 +428,16 @@ Public Class frmAbout
             e.Graphics.FillRectangle(backBrush, rect)
         End Using
         ' draw the @ symbol
-        Using brush1 As New LinearGradientBrush(rect, Color.DarkGray, Color.White, LinearGradientMode.Vertical)
+        Using symbolBrush As New LinearGradientBrush(rect, Color.DarkGray, Color.White, LinearGradientMode.Vertical)
             Using symbolFont As New Font(AppSettings2._menuFontName, 90, FontStyle.Bold)
-                e.Graphics.DrawString("@", symbolFont, brush1, -15, -28)
+                e.Graphics.DrawString("@", symbolFont, symbolBrush, -15, -28)
             End Using
         End Using
 
-        Dim format1 As New StringFormat()
+        Dim format As New StringFormat()
         Dim preferredFamily As String = "Orange LET"
-        Dim num2 As Integer = 30
-        Dim num As Integer = -1
+        Dim titleSize As Integer = 30
+        Dim lastStep As Integer = -1
         Dim titleFont As Font = Nothing
         ' Finds the title size in 2-point steps from 30pt. While measured width plus 10 fits the
         ' form, it grows; on the first overflow it steps back one size and stops. If 30pt is
@@ -447,123 +445,122 @@ Public Class frmAbout
         ' within 10 pixels of the edge.
         Do
             If titleFont IsNot Nothing Then titleFont.Dispose()
-            titleFont = New Font(preferredFamily, num2, FontStyle.Bold)
+            titleFont = New Font(preferredFamily, titleSize, FontStyle.Bold)
             ' A missing family is silently substituted, so the name comparison shows whether the
             ' preferred font is installed; otherwise the menu font is used, in bold where the
             ' family has it.
-            If (titleFont.Name = preferredFamily) Then
-            Else
+            If titleFont.Name <> preferredFamily Then
                 titleFont.Dispose()
-                titleFont = New Font(AppSettings2._menuFontName, num2, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                titleFont = New Font(AppSettings2._menuFontName, titleSize, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
             End If
             If (CInt(e.Graphics.MeasureString(MyBase.Text, titleFont).Width) + 10 <= Me.Width) Then
-                If ((num <> -1) AndAlso (num <> 1)) Then
+                If ((lastStep <> -1) AndAlso (lastStep <> 1)) Then
                     Exit Do
                 End If
                 If (CInt(e.Graphics.MeasureString(MyBase.Text, titleFont).Width) >= (Me.Width - 10)) Then
                     Exit Do
                 End If
-                num2 += 2
-                If (num = 0) Then
-                    Dim stepped As New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                titleSize += 2
+                If (lastStep = 0) Then
+                    Dim stepped As New Font(titleFont.Name, titleSize, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
                     titleFont.Dispose()
                     titleFont = stepped
                     Exit Do
                 End If
-                num = 1
+                lastStep = 1
             Else
-                num2 -= 2
-                If (num = 1) Then
-                    Dim stepped As New Font(titleFont.Name, num2, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
+                titleSize -= 2
+                If (lastStep = 1) Then
+                    Dim stepped As New Font(titleFont.Name, titleSize, CType(IIf(titleFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
                     titleFont.Dispose()
                     titleFont = stepped
                     Exit Do
                 End If
-                num = 0
+                lastStep = 0
             End If
         Loop
         'draw the app name
-        rect = New RectangleF(CSng(0.0!), CSng(0.0!), CSng((Me.Width - 6)), CSng(((Me.Height - Me.TreeView1.Height) - 2)))
-        format1.Alignment = StringAlignment.Center
-        format1.LineAlignment = StringAlignment.Center
+        rect = New RectangleF(0.0!, 0.0!, Me.Width - 6, Me.Height - Me.TreeView1.Height - 2)
+        format.Alignment = StringAlignment.Center
+        format.LineAlignment = StringAlignment.Center
         ' Black is drawn one pixel right of and below the white copy as a shadow; both are raised
         ' 10 pixels above centre.
-        e.Graphics.DrawString(MyBase.Text, titleFont, Brushes.Black, New RectangleF((rect.X + 1.0!), (rect.Y - 10), rect.Width, rect.Height), format1)
-        e.Graphics.DrawString(MyBase.Text, titleFont, Brushes.White, New RectangleF(rect.X, (rect.Y - 11), rect.Width, rect.Height), format1)
+        e.Graphics.DrawString(MyBase.Text, titleFont, Brushes.Black, New RectangleF((rect.X + 1.0!), (rect.Y - 10), rect.Width, rect.Height), format)
+        e.Graphics.DrawString(MyBase.Text, titleFont, Brushes.White, New RectangleF(rect.X, (rect.Y - 11), rect.Width, rect.Height), format)
         titleFont.Dispose()
-        format1.Alignment = StringAlignment.Far
-        format1.LineAlignment = StringAlignment.Near
-        Dim font2 As New Font(AppSettings2._menuFontName, 12, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Italic), FontStyle.Italic, FontStyle.Regular), FontStyle))
+        format.Alignment = StringAlignment.Far
+        format.LineAlignment = StringAlignment.Near
+        Dim editionFont As New Font(AppSettings2._menuFontName, 12, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Italic), FontStyle.Italic, FontStyle.Regular), FontStyle))
         Try
             ' Freeware shows "Plus" or "Free" depending on LicenseManager; other builds show
             ' "Professional". Example: "Professional Edition v2".
-            Dim s As String = String.Concat(CType(IIf(Me._isFreeware, CType(IIf(LicenseManager.IsLicensed, "Plus", "Free"), String), "Professional"), String), " Edition ", AppSettings.Version)
-            e.Graphics.DrawString(s, font2, Brushes.Black, New RectangleF(rect.X + 1.0!, rect.Y + 1.0!, rect.Width, rect.Height), format1)
-            e.Graphics.DrawString(s, font2, Brushes.Gold, rect, format1)
+            Dim editionText As String = String.Concat(CType(IIf(Me._isFreeware, CType(IIf(LicenseManager.IsLicensed, "Plus", "Free"), String), "Professional"), String), " Edition ", AppSettings.Version)
+            e.Graphics.DrawString(editionText, editionFont, Brushes.Black, New RectangleF(rect.X + 1.0!, rect.Y + 1.0!, rect.Width, rect.Height), format)
+            e.Graphics.DrawString(editionText, editionFont, Brushes.Gold, rect, format)
         Finally
-            If (font2 IsNot Nothing) Then font2.Dispose()
+            If (editionFont IsNot Nothing) Then editionFont.Dispose()
         End Try
-        format1.Alignment = StringAlignment.Far
-        format1.LineAlignment = StringAlignment.Far
-        Dim s1 As String = "汉化:译者(QQ-000000000)  台湾还开发:(" & Me._homeUrl & ")"
+        format.Alignment = StringAlignment.Far
+        format.LineAlignment = StringAlignment.Far
+        Dim lineText As String = "汉化:译者(QQ-000000000)  台湾还开发:(" & Me._homeUrl & ")"
         ' Label1 is a transparent, clickable overlay sized to the measured text and placed over
         ' the bottom line, where the home link is drawn.
-        Label1.Width = CInt(e.Graphics.MeasureString(s1, AppSettings2._menuFont).Width)
-        e.Graphics.DrawString(s1, Me.Font, Brushes.DimGray, rect, format1)
+        Label1.Width = CInt(e.Graphics.MeasureString(lineText, AppSettings2._menuFont).Width)
+        e.Graphics.DrawString(lineText, Me.Font, Brushes.DimGray, rect, format)
         Label1.Location = New Point(CInt(rect.Right - Label1.Width), CInt(rect.Bottom - 16))
 
         'draw the version
         rect.Height -= 16
         ' Each line sits 16 pixels above the previous one: the rectangle's bottom shrinks while
         ' alignment stays bottom-right.
-        e.Graphics.DrawString(String.Format("Version {0}", MyBase.Name), Me.Font, Brushes.Brown, rect, format1)
+        e.Graphics.DrawString(String.Format("Version {0}", MyBase.Name), Me.Font, Brushes.Brown, rect, format)
 
         'draw the key/reg status
         rect.Height -= 16
         titleFont = New Font(AppSettings2._menuFontName, AppSettings2._menuFont.Size, CType(IIf(AppSettings2._menuFont.FontFamily.IsStyleAvailable(FontStyle.Bold), FontStyle.Bold, FontStyle.Regular), FontStyle))
-        s1 = "  准许 "
+        lineText = "  准许 "
         If Not Me._isFreeware Then
             If (String.IsNullOrEmpty(Me.UserInfo(1))) Then
-                s1 = (s1 & CType(IIf(Me._isRegistered, Me.UserInfo(0), "未注册 ！"), String) & "  ")
+                lineText = (lineText & CType(IIf(Me._isRegistered, Me.UserInfo(0), "未注册 ！"), String) & "  ")
             Else
                 ' UserInfo(1) is a licence count. "1" gives "(1 license)", "5" gives "(5
                 ' licenses)" and "200" or more gives "(200+ licenses)". Val returns 0 for
                 ' non-numeric text, so that shows the singular.
-                s1 = s1 & CType(IIf(Me._isRegistered, Me.UserInfo(0) & " (" & Me.UserInfo(1) & CStr(IIf(Val(Me.UserInfo(1)) >= 200, "+", "")) & " license" & CStr(IIf(Val(Me.UserInfo(1)) > 1, "s", "")) & ")", "未注册 ！"), String) & "  "
+                lineText = lineText & CType(IIf(Me._isRegistered, Me.UserInfo(0) & " (" & Me.UserInfo(1) & CStr(IIf(Val(Me.UserInfo(1)) >= 200, "+", "")) & " license" & CStr(IIf(Val(Me.UserInfo(1)) > 1, "s", "")) & ")", "未注册 ！"), String) & "  "
             End If
         Else
             ' Re-applies the stored LicenseCode setting on every paint, so the licensee name drawn
             ' below reflects any change made through the licence menu.
             LicenseManager.ActivateLicense(GetSetting(AppSettings2._resourceName, "设置", "LicenseCode", ""))
-            s1 = s1 & CType(IIf(LicenseManager.LicenseeName = "", "非商业和个人使用", LicenseManager.LicenseeName), String) & "  "
+            lineText = lineText & CType(IIf(LicenseManager.LicenseeName = "", "非商业和个人使用", LicenseManager.LicenseeName), String) & "  "
         End If
         ' The extra 8 pixels and the 7-pixel indent below leave room for the boxed arrows drawn at
         ' both ends of Label2.
-        Label2.Width = CInt(e.Graphics.MeasureString(s1, titleFont).Width) + 8
+        Label2.Width = CInt(e.Graphics.MeasureString(lineText, titleFont).Width) + 8
         Label2.Location = New Point(CInt(rect.Right - Label2.Width), CInt(rect.Bottom - 16))
         rect.Width -= 7
         ' Blue when registered or a licensee name exists, green otherwise.
-        e.Graphics.DrawString(s1, titleFont, CType(IIf(Me._isRegistered OrElse (LicenseManager.LicenseeName <> ""), Brushes.RoyalBlue, Brushes.SeaGreen), Brush), rect, format1)
+        e.Graphics.DrawString(lineText, titleFont, CType(IIf(Me._isRegistered OrElse (LicenseManager.LicenseeName <> ""), Brushes.RoyalBlue, Brushes.SeaGreen), Brush), rect, format)
         titleFont.Dispose()
         rect.Width += 7
         e.Graphics.SmoothingMode = SmoothingMode.Default
         e.Graphics.DrawRectangle(Pens.Silver, (Me.Label2.Location.X + Me.Label2.Width - 8), Me.Label2.Location.Y - 1, 8, 15)
         e.Graphics.FillPolygon(Brushes.White, _
-            Me.method_3((Me.Label2.Location.X + Me.Label2.Width - 7), (Me.Label2.Location.Y + 6)))
+            Me.DownArrowPoints((Me.Label2.Location.X + Me.Label2.Width - 7), (Me.Label2.Location.Y + 6)))
         ' The white triangle is one pixel lower than the dark grey one, giving an embossed edge.
-        e.Graphics.FillPolygon(Brushes.DarkGray, Me.method_3((Me.Label2.Location.X + Me.Label2.Width - 7), (Me.Label2.Location.Y + 5)))
+        e.Graphics.FillPolygon(Brushes.DarkGray, Me.DownArrowPoints((Me.Label2.Location.X + Me.Label2.Width - 7), (Me.Label2.Location.Y + 5)))
 
         e.Graphics.DrawRectangle(Pens.Silver, (Me.Label2.Location.X - 1), Me.Label2.Location.Y - 1, 8, 15)
-        e.Graphics.FillPolygon(Brushes.White, Me.method_3(Me.Label2.Location.X, (Me.Label2.Location.Y + 6)))
-        e.Graphics.FillPolygon(Brushes.DarkGray, Me.method_3(Me.Label2.Location.X, (Me.Label2.Location.Y + 5)))
-        format1.Dispose()
+        e.Graphics.FillPolygon(Brushes.White, Me.DownArrowPoints(Me.Label2.Location.X, (Me.Label2.Location.Y + 6)))
+        e.Graphics.FillPolygon(Brushes.DarkGray, Me.DownArrowPoints(Me.Label2.Location.X, (Me.Label2.Location.Y + 5)))
+        format.Dispose()
     End Sub
 
     ''' <summary>
     ''' The small downward arrow drawn in a box at each end of the licence line, with its top left
     ''' corner at (x, y).
     ''' </summary>
-    Private Function method_3(ByVal x As Integer, ByVal y As Integer) As Point()
+    Private Function DownArrowPoints(ByVal x As Integer, ByVal y As Integer) As Point()
         Return New Point() {New Point(x + 1, y), New Point(x + 6, y), New Point(x + 3, y + 3)}
     End Function
 
@@ -621,8 +618,8 @@ Public Class frmAbout
                 End Select
             End If
             Application.DoEvents()
-        Catch exception1 As Exception
-            MessageBox.Show(exception1.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         End Try
     End Sub
 
@@ -630,8 +627,8 @@ Public Class frmAbout
         Try
             Process.Start(Me._homeUrl)
             Application.DoEvents()
-        Catch exception1 As Exception
-            MessageBox.Show(exception1.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         End Try
     End Sub
 
@@ -666,8 +663,8 @@ Public Class frmAbout
         Try
             ' Launches the link through the shell, which opens the default browser.
             Process.Start(Me.TreeView1.SelectedNode.Text)
-        Catch exception1 As Exception
-            MessageBox.Show(exception1.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Hand)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End Try
     End Sub
 
@@ -676,8 +673,8 @@ Public Class frmAbout
             ' Clipboard access can fail while another process holds it; the message box reports
             ' that.
             Clipboard.SetDataObject(Me.TreeView1.SelectedNode.Text)
-        Catch exception1 As Exception
-            MessageBox.Show(exception1.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Hand)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, MyBase.Text, MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End Try
     End Sub
 

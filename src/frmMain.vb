@@ -1667,8 +1667,7 @@ FontFound:
                 ' 检查引用的文件是否存在
                 If Not path Is Nothing Then
                     Dim fileInfo As New FileInfo(path)
-                    If fileInfo.Exists Then
-                    Else
+                    If Not fileInfo.Exists Then
                         Throw New ApplicationException("无效的文件名称的图像")
                     End If
                 End If
