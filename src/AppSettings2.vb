@@ -32,7 +32,7 @@ Module AppSettings2
     ''' AndAlso short-circuits, so DwmIsCompositionEnabled is only called on Windows 6.0 and later,
     ''' where the DWM API exists.
     ''' </summary>
-    Public _isCompositionEnabled As Boolean = If(_isWindowsVistaOrLater AndAlso NativeHelpers.DwmIsCompositionEnabled(), True, False)
+    Public _isCompositionEnabled As Boolean = _isWindowsVistaOrLater AndAlso NativeHelpers.DwmIsCompositionEnabled()
 
 
     ''' <summary>

@@ -26,11 +26,11 @@ Public Class GotoLabel
         ' LinearGradientBrush throws on a rectangle with zero width or height, which a minimized
         ' or collapsed form can have.
         If Me.DisplayRectangle.Height > 0 AndAlso Me.DisplayRectangle.Width > 0 Then
-            Dim mode As New System.Drawing.Drawing2D.LinearGradientBrush(Me.DisplayRectangle, SystemColors.ControlLightLight, SystemColors.Control, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
-            pevent.Graphics.FillRectangle(mode, Me.DisplayRectangle)
+            Dim backgroundBrush As New System.Drawing.Drawing2D.LinearGradientBrush(Me.DisplayRectangle, SystemColors.ControlLightLight, SystemColors.Control, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+            pevent.Graphics.FillRectangle(backgroundBrush, Me.DisplayRectangle)
             ' The brush holds a GDI+ object, so dispose it on every paint.
-            mode.Dispose()
-            mode = Nothing
+            backgroundBrush.Dispose()
+            backgroundBrush = Nothing
         End If
     End Sub
 

@@ -235,7 +235,7 @@ FontFound:
         Dim blue As Single = blueA * amount / 255.0F + blueB * CSng((255 - amount) / 255.0)
         Dim blueByte As Byte = CByte(blue)
 
-        Return Color.FromArgb(255, CInt(redByte), CInt(greenByte), CInt(blueByte))
+        Return Color.FromArgb(255, redByte, greenByte, blueByte)
 
     End Function
 
@@ -1015,7 +1015,7 @@ FontFound:
         Dim graphics As Graphics
         Dim gradientBrush As Drawing2D.LinearGradientBrush
         attributes.SetColorMatrix(colorMatrix)
-        graphics = Graphics.FromImage(DirectCast(bitmap, Image))
+        graphics = Graphics.FromImage(bitmap)
         graphics.DrawImage(bitmap, New Rectangle(0, 0, width, height), 0, 0, width, height, GraphicsUnit.Pixel, attributes)
         If gradientMode > -1 Then
             If Not reverse Then
@@ -1586,8 +1586,7 @@ FontFound:
         Try
             _extension = ".resx"
             reader = New ResXResourceReader(path)
-            _document = New ResourceDocument(reader, _
-                DirectCast(lvImageList, ListView))
+            _document = New ResourceDocument(reader, lvImageList)
             PropertyGrid1.SelectedObject = _document
         Finally
             If reader IsNot Nothing Then
@@ -1606,8 +1605,7 @@ FontFound:
         Try
             _extension = ".resources"
             reader = New ResourceReader(path)
-            _document = New ResourceDocument(reader, _
-                DirectCast(lvImageList, ListView))
+            _document = New ResourceDocument(reader, lvImageList)
             PropertyGrid1.SelectedObject = _document
         Finally
             ' 关闭资源读取器

@@ -121,18 +121,17 @@ Public Class ComponentResourceLoader
                         If compName IsNot Nothing AndAlso compName <> "" Then
 
                             'We set it in two passes, first we apply the object's own resources, then the collection entries
-                            Dim obj As Object = comp
                             ' This applies keys such as "Button1.Text" to the component's
                             ' properties.
-                            resourceManager.ApplyResources(obj, compName)
+                            resourceManager.ApplyResources(comp, compName)
 
                             'Handle the AutoSerializeCollection case ("Content")
                             Dim compProperty As PropertyDescriptor
-                            For Each compProperty In TypeDescriptor.GetProperties(obj)
+                            For Each compProperty In TypeDescriptor.GetProperties(comp)
                                 'Check the property for its serialization attributes
                                 If compProperty.SerializationVisibility = DesignerSerializationVisibility.Content Then
                                     'This object needs to be autoserialized
-                                    Dim subObj As Object = compProperty.GetValue(obj)
+                                    Dim subObj As Object = compProperty.GetValue(comp)
                                     If TypeOf subObj Is IList Then
                                         'This is a collection, generate resource for each entry of the collection
                                         Dim element As Integer = 0
