@@ -256,41 +256,41 @@ Public Class GradientLabel
         If Not FlatText Then
             If Not gradientTextEnabled Then
                 Using highlightBrush As New SolidBrush(HighlightColor), shadowBrush As New SolidBrush(ShadowColor), foreBrush As New SolidBrush(ForeColor)
-                    gfx.DrawString(Text, Font, highlightBrush, CType(CInt(ClientRectangle.Width / 2), Single), CType(CInt(ClientRectangle.Height / 2), Single), format)
+                    gfx.DrawString(Text, Font, highlightBrush, CInt(ClientRectangle.Width / 2), CInt(ClientRectangle.Height / 2), format)
 
                     ' Layers are drawn back to front. Highlight is at +0, shadow at twice TextOffset,
                     ' and ForeColor is last at TextOffset, so it sits on top between them.
-                    gfx.DrawString(Text, Font, shadowBrush, CType(CInt(ClientRectangle.Width / 2) + 2 * TextOffset, Single), CType(CInt(ClientRectangle.Height / 2) + 2 * TextOffset, Single), format)
-                    gfx.DrawString(Text, Font, foreBrush, CType(CInt(ClientRectangle.Width / 2) + TextOffset, Single), CType(CInt(ClientRectangle.Height / 2) + TextOffset, Single), format)
+                    gfx.DrawString(Text, Font, shadowBrush, CInt(ClientRectangle.Width / 2) + 2 * TextOffset, CInt(ClientRectangle.Height / 2) + 2 * TextOffset, format)
+                    gfx.DrawString(Text, Font, foreBrush, CInt(ClientRectangle.Width / 2) + TextOffset, CInt(ClientRectangle.Height / 2) + TextOffset, format)
                 End Using
             Else
                 'Den De Linear Gradient Mode
                 'Horizontal
                 'Setlai De New Rectangle
-                Dim nra As New RectangleF(ClientRectangle.X, CType(CInt(ClientSize.Height / 2), Single), CType(Math.Max(1, CInt(CType(Len(Text) * Font.Size, Single))), Single), CType(CInt(Font.Size), Single))
+                Dim textBounds As New RectangleF(ClientRectangle.X, CInt(ClientSize.Height / 2), Math.Max(1, CInt(Len(Text) * Font.Size)), CInt(Font.Size))
                 'Tao Ra De New Gradient Brush
-                Dim nrd As New LinearGradientBrush(nra, HighlightColor, ForeColor, LinearGradientMode.Horizontal)
+                Dim textBrush As New LinearGradientBrush(textBounds, HighlightColor, ForeColor, LinearGradientMode.Horizontal)
                 'Draw De Text Len Tren Client Area
-                gfx.DrawString(Text, Font, nrd, ClientRectangle.X, CType(CInt(ClientRectangle.Height / 2), Single), format)
-                'Release nrd
-                nrd.Dispose()
+                gfx.DrawString(Text, Font, textBrush, ClientRectangle.X, CInt(ClientRectangle.Height / 2), format)
+                'Release textBrush
+                textBrush.Dispose()
             End If
         Else
 
             ' The layout rectangle is inset 1 pixel from the left and is 2 pixels shorter than the
             ' client area.
-            Dim nra As New RectangleF(ClientRectangle.X + 1, ClientRectangle.Y, ClientRectangle.Width, ClientRectangle.Height - 2)
+            Dim textBounds As New RectangleF(ClientRectangle.X + 1, ClientRectangle.Y, ClientRectangle.Width, ClientRectangle.Height - 2)
 
             If Not gradientTextEnabled Then
                 Using foreBrush As New SolidBrush(ForeColor)
-                    gfx.DrawString(Text, Font, foreBrush, nra, format)
+                    gfx.DrawString(Text, Font, foreBrush, textBounds, format)
                 End Using
             Else
                 ' The gradient spans the layout rectangle, from HighlightColor at the left edge to
                 ' ForeColor at the right.
-                Dim nrd As New LinearGradientBrush(nra, HighlightColor, ForeColor, LinearGradientMode.Horizontal)
-                gfx.DrawString(Text, Font, nrd, nra, format)
-                nrd.Dispose()
+                Dim textBrush As New LinearGradientBrush(textBounds, HighlightColor, ForeColor, LinearGradientMode.Horizontal)
+                gfx.DrawString(Text, Font, textBrush, textBounds, format)
+                textBrush.Dispose()
             End If
         End If
 
